@@ -1,0 +1,106 @@
+' The tests' shared helpers: the SQL Server stand-in started over a new data folder, a connection made
+' as the program makes it, and a driver for the modal windows (MsgBox and dialogs) that the code opens.
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module Pomocnicze
+
+    Private ReadOnly Serwery As New List(Of Process)
+
+    Public Function KatalogRepo() As String
+        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
+            d = d.Parent
+        Loop
+        Return d.FullName
+    End Function
+
+    ''' <summary>Starts the stand-in on a free loopback port over a new data folder (so its database is new) and returns the server name.</summary>
+    Public Function UruchomSerwer() As String
+        Dim exe = Directory.GetFiles(Path.Combine(KatalogRepo(), "stubs", "mssql"), "*.exe", SearchOption.AllDirectories).First(Function(f) f.Contains(Path.DirectorySeparatorChar & "bin" & Path.DirectorySeparatorChar))
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim dane = Path.Combine(Path.GetTempPath(), "gt_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dane)
+        Dim p = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --data """ & dane & """") With {.UseShellExecute = False})
+        Serwery.Add(p)
+        For i = 1 To 100
+            Try
+                Using c As New TcpClient("127.0.0.1", port)
+                    Exit For
+                End Using
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Return "127.0.0.1," & port
+    End Function
+
+    ''' <summary>Connects to the demo company database as WyborBazy and UstawSQL do.</summary>
+    Public Function Polacz(ByVal serwer As String, Optional ByVal baza As String = "GT_DEMO") As Wspolne_RALSAZA.StructBazaSQL_NonCOM
+        Dim c As New Wspolne_RALSAZA.StructBazaSQL_NonCOM With {.SqlSrv = serwer, .SqlBaza = baza, .SqlLogin = "sa", .SqlHaslo = "x"}
+        Assert.True(Wspolne_RALSAZA.UstawSQL(c))
+        Return c
+    End Function
+
+    Public Sub ZatrzymajSerwery()
+        For Each p In Serwery
+            Try
+                p.Kill()
+            Catch ex As Exception
+            End Try
+        Next
+        Serwery.Clear()
+    End Sub
+
+    ''' <summary>The text of a message box that blad or MsgBox opened, Nothing for other forms.</summary>
+    Public Function TekstKomunikatu(ByVal f As Form) As String
+        Dim pole = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return If(pole Is Nothing, Nothing, CStr(pole.GetValue(f)))
+    End Function
+End Module
+
+''' <summary>
+''' While it lives, a timer on the calling thread hands every window opened after its start to obsluga
+''' once; message boxes are answered with Odpowiedz and their texts kept in Komunikaty.
+''' </summary>
+Public Class Okna
+    Implements IDisposable
+    Public ReadOnly Komunikaty As New List(Of String)
+    Public Odpowiedz As DialogResult = DialogResult.OK
+    Private ReadOnly Obsluga As Action(Of Form)
+    Private ReadOnly Znane As New HashSet(Of Form)
+    Private WithEvents Zegar As New Timer With {.Interval = 150}
+
+    Public Sub New(Optional ByVal obsluga As Action(Of Form) = Nothing)
+        Me.Obsluga = obsluga
+        For Each f As Form In Application.OpenForms
+            Znane.Add(f)
+        Next
+        Zegar.Start()
+    End Sub
+
+    Private Sub Zegar_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Zegar.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Znane.Contains(f) OrElse Not f.Visible Then Continue For
+            Znane.Add(f)
+            Dim tekst = TekstKomunikatu(f)
+            If tekst IsNot Nothing Then
+                Komunikaty.Add(tekst)
+                f.DialogResult = Odpowiedz
+            ElseIf Obsluga IsNot Nothing Then
+                Obsluga(f)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Zegar.Stop()
+        Zegar.Dispose()
+    End Sub
+End Class
