@@ -128,9 +128,8 @@ Partial Public Class Form1
             'dla korekt dodaj dane
             zmXmlNodeKorekta = FindDataSubXml(dokument, "KOREKTA")
             If zmXmlNodeKorekta IsNot Nothing Then
-                ' The correction date is parsed as mmddyyyy, while the document dates above use
-                ' yyyymmdd.
-                If FindDataXmlAttributeType(zmXmlNodeKorekta, "DATA", datData, Str2DateEnum.mmddyyyy) Then
+                ' The correction date is parsed as yyyymmdd, like the document dates above.
+                If FindDataXmlAttributeType(zmXmlNodeKorekta, "DATA", datData, Str2DateEnum.yyyymmdd) Then
                     dokRewGT("dok_DataWystawKor") = datData
                 Else
                     bolImportOK_DOK = False

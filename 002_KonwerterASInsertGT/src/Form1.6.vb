@@ -447,7 +447,7 @@ Partial Public Class Form1
       For Each w1 As DataRow In Firmy.Rows
        pg1.Value = 95 + Int(c / r * 5)
        c += 1
-       KonNazwa1 = Zapis_EPP.TxtConvert(pll, "WIN", w1.Item("kh_nazwa").ToString().Trim())
+       KonNazwa1 = Zapis_EPP.TxtConvert(pll, "WIN", w1.Item("kh_nazwaPelna").ToString().Trim())
        KonNazwa2 = Zapis_EPP.TxtConvert(pll, "WIN", w1.Item("kh_nazwa").ToString().Trim())
        KonAdres = Zapis_EPP.TxtConvert(pll, "WIN", w1.Item("kh_adres").ToString().Trim())
        KonMiasto = Zapis_EPP.TxtConvert(pll, "WIN", w1.Item("kh_miasto").ToString().Trim())

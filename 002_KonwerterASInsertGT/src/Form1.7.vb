@@ -118,6 +118,7 @@ Partial Public Class Form1
             dataWplywu = ""
 
             ruchGosp = rw("dok_Rodzaj")
+            seria = Zapis_EPP.TxtConvert(pll, "WIN", rw("dok_numerKor").ToString.Trim)
             ' A null correction date becomes empty. Only types 5, 6 and 14 replace an empty one
             ' with the issue date.
             dataKor = IIf(IsDBNull(rw("dok_DataWystawKor")), "", Zapis_EPP.dateconv(rw("dok_DataWystawKor")))
