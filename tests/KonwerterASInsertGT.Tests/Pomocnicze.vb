@@ -58,10 +58,77 @@ Public Module Pomocnicze
         Serwery.Clear()
     End Sub
 
+    Private UI As Form
+
+    ''' <summary>
+    ''' Runs akcja on one long-lived thread with a message loop, as the program runs on its main thread:
+    ''' the main window and the default instances of My.Forms belong to that thread.
+    ''' </summary>
+    Public Sub NaWatkuUI(ByVal akcja As Action)
+        If UI Is Nothing Then
+            Dim gotowe As New Threading.ManualResetEvent(False)
+            Dim t As New Threading.Thread(Sub()
+                                              UI = New Form()
+                                              Dim h = UI.Handle
+                                              gotowe.Set()
+                                              Application.Run()
+                                          End Sub)
+            t.SetApartmentState(Threading.ApartmentState.STA)
+            t.IsBackground = True
+            t.Start()
+            gotowe.WaitOne()
+        End If
+        Dim wyjatek As Exception = Nothing
+        UI.Invoke(Sub()
+                      Try
+                          akcja()
+                      Catch ex As Exception
+                          wyjatek = ex
+                      End Try
+                  End Sub)
+        If wyjatek IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(wyjatek).Throw()
+    End Sub
+
+    ''' <summary>Pumps messages until warunek holds or the time runs out.</summary>
+    Public Function Czekaj(ByVal warunek As Func(Of Boolean), Optional ByVal sekundy As Integer = 30) As Boolean
+        Dim koniec = Date.Now.AddSeconds(sekundy)
+        Do Until warunek()
+            If Date.Now > koniec Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
     ''' <summary>The text of a message box that blad or MsgBox opened, Nothing for other forms.</summary>
     Public Function TekstKomunikatu(ByVal f As Form) As String
         Dim pole = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         Return If(pole Is Nothing, Nothing, CStr(pole.GetValue(f)))
+    End Function
+    ''' <summary>The text that TipShowUni last showed with this tooltip.</summary>
+    Public Function TekstPodpowiedzi(ByVal tt As ToolTip) As String
+        Dim okno = CType(GetType(ToolTip).GetField("tooltip_window", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tt), Control)
+        Return okno.Text.Replace(vbCrLf, " ").Trim()
+    End Function
+
+    ''' <summary>In an open or save file dialog, types the file name and confirms it; False for other windows.</summary>
+    Public Function WybierzPlik(ByVal f As Form, ByVal sciezka As String) As Boolean
+        Dim wszystkie = Potomkowie(f).ToList()
+        Dim nazwa = wszystkie.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+        Dim przycisk = wszystkie.OfType(Of Button)().FirstOrDefault(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", "")))
+        If nazwa Is Nothing OrElse przycisk Is Nothing Then Return False
+        nazwa.Text = sciezka
+        przycisk.PerformClick()
+        Return True
+    End Function
+
+    Private Iterator Function Potomkowie(ByVal c As Control) As IEnumerable(Of Control)
+        For Each d As Control In c.Controls
+            Yield d
+            For Each e In Potomkowie(d)
+                Yield e
+            Next
+        Next
     End Function
 End Module
 
@@ -73,6 +140,7 @@ Public Class Okna
     Implements IDisposable
     Public ReadOnly Komunikaty As New List(Of String)
     Public Odpowiedz As DialogResult = DialogResult.OK
+    Private ReadOnly Bledy As New List(Of Exception)
     Private ReadOnly Obsluga As Action(Of Form)
     Private ReadOnly Znane As New HashSet(Of Form)
     Private WithEvents Zegar As New Timer With {.Interval = 150}
@@ -94,7 +162,15 @@ Public Class Okna
                 Komunikaty.Add(tekst)
                 f.DialogResult = Odpowiedz
             ElseIf Obsluga IsNot Nothing Then
-                Obsluga(f)
+                ' Handed on from the message loop, not from this tick, so that a dialog the handler
+                ' opens is met by the timer too.
+                f.BeginInvoke(New Action(Sub()
+                                             Try
+                                                 Obsluga(f)
+                                             Catch ex As Exception
+                                                 Bledy.Add(ex)
+                                             End Try
+                                         End Sub))
             End If
         Next
     End Sub
@@ -102,5 +178,6 @@ Public Class Okna
     Public Sub Dispose() Implements IDisposable.Dispose
         Zegar.Stop()
         Zegar.Dispose()
+        If Bledy.Count > 0 Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Bledy(0)).Throw()
     End Sub
 End Class
