@@ -87,7 +87,7 @@ Public Class Zapis_EPP
             pg1.Value = pg_start + Int(licz_rzedow / licz_tak_nie * 20)
             rz_tw = sd_tw.Rows.Find(rzad("tw_id"))
             If rz_tw Is Nothing Then
-                blad("Błąd dla towaru o id tw=" + rzad("tw_id"), Nothing, Nothing, Nothing)
+                blad("Błąd dla towaru o id tw=" & rzad("tw_id"), Nothing, Nothing, Nothing)
                 Return False
             End If
 
@@ -489,7 +489,7 @@ Public Class Zapis_EPP
             If IsDBNull(rzad("kh_id")) = False Then
                 rz_kh = sd_kh.Rows.Find(rzad("kh_id"))
                 If rz_kh Is Nothing Then
-                    blad("Błąd dla kontrahenta o id kh=" + rzad("kh_id"), Nothing, Nothing, Nothing)
+                    blad("Błąd dla kontrahenta o id kh=" & rzad("kh_id"), Nothing, Nothing, Nothing)
                     Return False
                 End If
 

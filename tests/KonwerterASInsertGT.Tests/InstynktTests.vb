@@ -1,0 +1,70 @@
+' tw_instynkt's product search in a symbol box, as a derived form class uses it (job 14).
+Public Class InstynktTests
+    Implements IClassFixture(Of BazaKlasy)
+    Private ReadOnly Conn As SqlClient.SqlConnection
+
+    Public Sub New(ByVal b As BazaKlasy)
+        Conn = b.Conn
+    End Sub
+
+    ''' <summary>The caller's derived class: Enter on a confirmed product lands here.</summary>
+    Private Class WyborTowaru
+        Inherits tw_instynkt
+        Public Zatwierdzone As New List(Of Integer)
+        Public Overrides Sub Wykonaj_Po_Enter()
+            Zatwierdzone.Add(TwId_Wybranego)
+        End Sub
+    End Class
+
+    Private Shared Sub Wpisz(ByVal t As tw_instynkt, ByVal pole As TextBox, ByVal tekst As String)
+        For Each z In tekst
+            t.InstynktKeyPress(New KeyPressEventArgs(z)) ' KeyPress comes before the box takes the key
+            pole.Text = If(z = ChrW(8), pole.Text.Remove(pole.Text.Length - 1), pole.Text & z)
+        Next
+    End Sub
+
+    Private Shared Function Klawisz(ByVal t As tw_instynkt, ByVal k As Keys) As KeyEventArgs
+        Dim e As New KeyEventArgs(k)
+        t.InstynktKeyDown(e)
+        Return e
+    End Function
+
+    <Fact>
+    Public Sub Wyszukiwanie_ListaStrzalkiDwaEnteryEsc()
+        Using fm As New Form, symbol As New TextBox, nazwa As New Label, cena As New Label, lista As New ListBox, tip As New ToolTip
+            fm.Controls.AddRange({symbol, nazwa, cena, lista})
+            fm.Show()
+            Dim t As New WyborTowaru
+            t.Init(symbol, nazwa, cena, lista, 1, Conn, tip, tw_instynkt.GTTypDok.FS)
+
+            ' FS settings: sorted by description, products without free stock in MAG left out
+            ' (CUKIER-1KG has none, HERB-100 all reserved), blocked KAWA-ZIARNO never listed.
+            Wpisz(t, symbol, "k")
+            Assert.True(lista.Visible)
+            Assert.Equal({"KARTON - Karton zbiorczy zwrotny", "KAWA-500 - Kawa mielona 500 g"}, lista.Items.Cast(Of String)())
+            Assert.Equal(0, lista.SelectedIndex)
+            Assert.True(Klawisz(t, Keys.Down).SuppressKeyPress)
+            Klawisz(t, Keys.Down) ' stays on the last one
+            Klawisz(t, Keys.Up)
+            Klawisz(t, Keys.Down)
+            Assert.Equal(1, lista.SelectedIndex)
+
+            Klawisz(t, Keys.Return) ' the first Enter shows the chosen product
+            Assert.Equal("KAWA-500", symbol.Text)
+            Assert.Equal("Kawa mielona 500 g", nazwa.Text)
+            Assert.Equal("18,50", cena.Text)
+            Assert.False(lista.Visible)
+            Assert.Empty(t.Zatwierdzone)
+            Klawisz(t, Keys.Return) ' the second confirms it
+            Assert.Equal({1}, t.Zatwierdzone)
+
+            Wpisz(t, symbol, "x")
+            Assert.False(lista.Visible) ' nothing matches KAWA-500x
+            Wpisz(t, symbol, ChrW(8)) ' backspace: KAWA-500 again
+            Assert.True(lista.Visible)
+            Klawisz(t, Keys.Escape)
+            Assert.Equal("", symbol.Text)
+            Assert.False(lista.Visible)
+        End Using
+    End Sub
+End Class
