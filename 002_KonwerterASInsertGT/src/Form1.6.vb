@@ -217,7 +217,7 @@ Partial Public Class Form1
   Return myres
  End Function
 
- Private Sub lk_ZaznaczOkres_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+ Private Sub lk_ZaznaczOkres_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lk_ZaznaczOkres.LinkClicked
   For Each w1 As DataRow In Faktury.Rows
    ' Rows in the range, ends included, are marked; rows outside keep their current mark.
    If w1.Item("dok_DataWystaw") >= OkresZaznacz.DataOd And w1.Item("dok_DataWystaw") <= OkresZaznacz.DataDo Then
@@ -226,19 +226,19 @@ Partial Public Class Form1
   Next
  End Sub
 
- Private Sub lk_zaznacz_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+ Private Sub lk_zaznacz_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lk_zaznacz.LinkClicked
   For Each w1 As DataRow In Faktury.Rows
    w1.Item("zaznacz") = True
   Next
  End Sub
 
- Private Sub lk_odznacz_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+ Private Sub lk_odznacz_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lk_odznacz.LinkClicked
   For Each w1 As DataRow In Faktury.Rows
    w1.Item("zaznacz") = False
   Next
  End Sub
 
- Private Sub bt_PrzerwijImport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+ Private Sub bt_PrzerwijImport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles bt_PrzerwijImport.Click
   PrzerwijImport = True
  End Sub
 
@@ -326,7 +326,7 @@ Partial Public Class Form1
   Return sval
  End Function
 
- Private Sub bt_GenerujEPP_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+ Private Sub bt_GenerujEPP_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles bt_GenerujEPP.Click
   GenerujEPP()
  End Sub
 
@@ -545,7 +545,7 @@ Partial Public Class Form1
   Return sval
  End Function
 
- Private Sub bt_przegladaj_EPP_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+ Private Sub bt_przegladaj_EPP_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles bt_przegladaj_EPP.Click
   Dim loadFileDialog As New SaveFileDialog
   Try
    If tx_insert_eksport_file.Text.Trim().Length > 0 Then

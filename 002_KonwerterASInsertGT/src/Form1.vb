@@ -142,25 +142,25 @@ Partial Public Class Form1
         InitializeComponent()
     End Sub
 
-    Private Sub KonfiguracjaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub KonfiguracjaToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles KonfiguracjaToolStripMenuItem.Click
         Dim fm1 As New fm_konfiguracja
         fm1.ShowDialog() : fm1.Close() : fm1.Dispose()
     End Sub
 
-    Private Sub WyjścieToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub WyjścieToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles WyjścieToolStripMenuItem.Click
         ' End stops the process at once without raising form closing events, so the SQL connection
         ' must be closed first.
         ZamknijSQL() : End
     End Sub
 
-    Private Sub OProgramieToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub OProgramieToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles OProgramieToolStripMenuItem.Click
         Dim fm As New fm_about
         fm.init(False)
         fm.Close() : fm.Dispose()
     End Sub
 
 
-    Private Sub bt_Wczytaj_Plik_AS_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub bt_Wczytaj_Plik_AS_Click(sender As System.Object, e As System.EventArgs) Handles bt_Wczytaj_Plik_AS.Click
         ' The default button is No, so pressing Enter keeps the loaded data. Continuing clears it
         ' further on.
         If lb_wygeneruj.Visible Then If MsgBox("Nie są wygenerowane dane do Rewizora !!! Kontynuować ?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Pytanie") = MsgBoxResult.No Then Exit Sub
@@ -218,7 +218,12 @@ Partial Public Class Form1
         ' The flag is raised before RunWorkerAsync, so the wait loop below cannot see False before
         ' the worker has started.
         bgwLogImport_work = True
+        ' The load writes to the log window that the worker creates, so it waits for that window.
+        ffm = Nothing
         bgwLogImport.RunWorkerAsync()
+        Do While ffm Is Nothing
+            Threading.Thread.Sleep(10)
+        Loop
 
         'moduly import
         import_as(tx_as_import_file.Text.Trim())
@@ -250,7 +255,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub bt_PokazKategorie_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub bt_PokazKategorie_Click(sender As System.Object, e As System.EventArgs) Handles bt_PokazKategorie.Click
 
         Dim szablony As DataTable
         If Faktury.Rows.Count = 0 Then
@@ -314,7 +319,7 @@ Partial Public Class Form1
         Return sz
     End Function
     'Wybór pliku wejściowego
-    Private Sub bt_przegladaj_AS_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub bt_przegladaj_AS_Click(sender As System.Object, e As System.EventArgs) Handles bt_przegladaj_AS.Click
 
         ' Definiujemy dialog
         Dim dlg As New OpenFileDialog
