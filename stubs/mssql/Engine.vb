@@ -24,10 +24,11 @@ Public Class Engine
     ''' <summary>file Nothing: the master context, a database of its own in memory.</summary>
     Public Sub New(file As String)
         Name = If(file Is Nothing, "master", IO.Path.GetFileNameWithoutExtension(file))
-        Conn = New SqliteConnection("Data Source=" & If(file, ":memory:"))
+        ' WAL is named when opening: Open otherwise sets the journal mode back, which another
+        ' session holding the file forbids.
+        Conn = New SqliteConnection("Data Source=" & If(file, ":memory:") & If(file Is Nothing, "", ";Journal Mode=Wal"))
         Conn.Open()
         Exec("PRAGMA busy_timeout=10000")
-        If file IsNot Nothing Then Exec("PRAGMA journal_mode=WAL")
     End Sub
 
     Public Sub Close()
