@@ -28,6 +28,7 @@ Public Module Pomocnicze
         Dim dane = Path.Combine(Path.GetTempPath(), "gt_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dane)
         Dim p = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --data """ & dane & """") With {.UseShellExecute = False})
+        If Serwery.Count = 0 Then AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() ZatrzymajSerwery()
         Serwery.Add(p)
         For i = 1 To 100
             Try

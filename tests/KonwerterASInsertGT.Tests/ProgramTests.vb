@@ -12,12 +12,12 @@ Public Module Program
     ''' <summary>The main window after the program's start; call on the UI thread.</summary>
     Public Function Uruchomiony() As Form1
         If Okno Is Nothing Then
-            Serwer = UruchomSerwer()
+            If Serwer Is Nothing Then Serwer = UruchomSerwer()
             Using o As New Okna(AddressOf DialogiStartu)
+                KomunikatyStartu = o.Komunikaty
                 Okno = Global.KonwerterASInsertGT.My.MyProject.Forms.Form1
                 Okno.Show()
                 Assert.True(Czekaj(Function() Okno.PrgInit, 60), "start nie zakończony")
-                KomunikatyStartu = o.Komunikaty
             End Using
         End If
         Return Okno
