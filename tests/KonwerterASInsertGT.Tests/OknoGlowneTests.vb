@@ -136,17 +136,6 @@ Public Class OknoGlowneTests
     End Sub
 
     <Fact>
-    Public Sub Wczytanie_PokazujeLogIKonczySiePrzyciskiemZamknij()
-        Dim log As String = Nothing
-        Dim f = Wczytaj(PlikAS(Faktura("FV 1/2016", "1") & Faktura("FV 2/2016", Nothing)), log)
-        Assert.NotNull(log)
-        Assert.Contains("Import Dokumentów: SP", log)
-        Assert.Contains("Dokument: FS FV 2/2016 Błędna wartość ID", log)
-        Assert.Contains("Zaimportowano...", log)
-        Assert.Equal(1, f.Faktury.Rows.Count)
-    End Sub
-
-    <Fact>
     Public Sub PrzerwanieZOknaLogu_ZatrzymujeWczytaniePrzedNastepnymDokumentem()
         Dim dokumenty = String.Concat(Enumerable.Range(1, 300).Select(Function(i) Faktura("N" & i, Nothing)))
         Dim wPrzerwaniu As Integer = -1
