@@ -364,6 +364,7 @@ Public Class Wspolne_RALSAZA
             Try
                 DataTbl.Clear()
                 DataTbl.Rows.Clear()
+                DataTbl.PrimaryKey = Nothing
                 DataTbl.Columns.Clear()
                 If myConnection.State <> ConnectionState.Open Then
                     myConnection.Open()

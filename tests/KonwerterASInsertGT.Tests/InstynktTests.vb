@@ -11,9 +11,21 @@ Public Class InstynktTests
     Private Class WyborTowaru
         Inherits tw_instynkt
         Public Zatwierdzone As New List(Of Integer)
+        Public Wywolane As New List(Of String)
         Public Overrides Sub Wykonaj_Po_Enter()
             Zatwierdzone.Add(TwId_Wybranego)
         End Sub
+        Public Overrides Sub Wykonaj_Po_F3()
+            Wywolane.Add("F3")
+        End Sub
+        Public Overrides Function Wykonaj_Po_F2() As String
+            Wywolane.Add("F2")
+            Return "HERB-100"
+        End Function
+        Public Overrides Function Wykonaj_Po_Insert() As String
+            Wywolane.Add("Insert")
+            Return ""
+        End Function
     End Class
 
     Private Shared Sub Wpisz(ByVal t As tw_instynkt, ByVal pole As TextBox, ByVal tekst As String)
@@ -65,6 +77,17 @@ Public Class InstynktTests
             Klawisz(t, Keys.Escape)
             Assert.Equal("", symbol.Text)
             Assert.False(lista.Visible)
+
+            ' The derived form's hooks: F2 hands back a product that is then shown, F3 acts only on
+            ' a found symbol, an empty answer to Insert changes nothing.
+            Klawisz(t, Keys.F2)
+            Assert.Equal("HERB-100", symbol.Text)
+            Klawisz(t, Keys.F3)
+            Klawisz(t, Keys.Insert)
+            Assert.Equal("HERB-100", symbol.Text)
+            symbol.Text = "NIEMA"
+            Klawisz(t, Keys.F3)
+            Assert.Equal({"F2", "F3", "Insert"}, t.Wywolane)
         End Using
     End Sub
 End Class
