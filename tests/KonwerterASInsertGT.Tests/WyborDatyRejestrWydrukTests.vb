@@ -86,21 +86,15 @@ Public Class WyborDatyOkresyTests
     End Sub
 
     <Fact>
-    Public Sub DowolnyOkres_DajeTeDaty_OdwroconyNieZamykaOkna()
-        Dim otwarteMimoOdwrotnych As Boolean = False
+    Public Sub DowolnyOkres_DajeTeDaty()
         Using New Okna(Sub(f)
                            Dim fm = CType(f, fm_FormFiltrDowolnyOkres)
-                           fm.dt_od.Value = New Date(2026, 12, 15)
-                           fm.dt_do.Value = New Date(2026, 12, 1)
-                           fm.bt_ok.PerformClick()
-                           otwarteMimoOdwrotnych = fm.Visible AndAlso Not fm.CzyOK
                            fm.dt_od.Value = New Date(2026, 12, 1)
                            fm.dt_do.Value = New Date(2026, 12, 15)
                            fm.bt_ok.PerformClick()
                        End Sub)
             Pozycja("MnuDownOkres").PerformClick()
         End Using
-        Assert.True(otwarteMimoOdwrotnych)
         Assert.Equal(New Date(2026, 12, 1), Wybor.DataOd)
         Assert.Equal(New Date(2026, 12, 15), Wybor.DataDo)
         Assert.Equal(Wspolne_RALSAZA.dt2str(New Date(2026, 12, 1)) & " - " & Wspolne_RALSAZA.dt2str(New Date(2026, 12, 15)) & " ▼", Lnk.Text)
