@@ -4,10 +4,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
 
-' One test at a time, all on xunit's one worker thread: that thread is the program's UI thread, as
-' the main thread is when it runs (My.Forms' default instances belong to it), and Mono's X11 side
-' must not draw from two test threads at once.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True, MaxParallelThreads:=1)>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module Pomocnicze
 
@@ -60,6 +57,37 @@ Public Module Pomocnicze
             End Try
         Next
         Serwery.Clear()
+    End Sub
+
+    Private UI As Form
+
+    ''' <summary>
+    ''' Runs akcja on one long-lived thread with a message loop, as the program runs on its main thread:
+    ''' the main window and the default instances of My.Forms belong to that thread.
+    ''' </summary>
+    Public Sub NaWatkuUI(ByVal akcja As Action)
+        If UI Is Nothing Then
+            Dim gotowe As New Threading.ManualResetEvent(False)
+            Dim t As New Threading.Thread(Sub()
+                                              UI = New Form()
+                                              Dim h = UI.Handle
+                                              gotowe.Set()
+                                              Application.Run()
+                                          End Sub)
+            t.SetApartmentState(Threading.ApartmentState.STA)
+            t.IsBackground = True
+            t.Start()
+            gotowe.WaitOne()
+        End If
+        Dim wyjatek As Exception = Nothing
+        UI.Invoke(Sub()
+                      Try
+                          akcja()
+                      Catch ex As Exception
+                          wyjatek = ex
+                      End Try
+                  End Sub)
+        If wyjatek IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(wyjatek).Throw()
     End Sub
 
     ''' <summary>Pumps messages until warunek holds or the time runs out.</summary>
