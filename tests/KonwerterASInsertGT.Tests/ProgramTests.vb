@@ -11,6 +11,7 @@ Public Module Program
 
     ''' <summary>The main window after the program's start; call on the UI thread.</summary>
     Public Function Uruchomiony() As Form1
+        If Okno IsNot Nothing Then Okno.Show()
         If Okno Is Nothing Then
             If Serwer Is Nothing Then Serwer = UruchomSerwer()
             Using o As New Okna(AddressOf DialogiStartu)
@@ -87,6 +88,20 @@ Public Module Program
 End Module
 
 Public Class ProgramTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' After each test the main window is hidden with its balloon tips, so that nothing of it draws on
+    ''' its thread while the next tests draw on theirs (Mono's X11 side does not bear that).
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        NaWatkuUI(Sub()
+                      Dim f = Uruchomiony()
+                      f.ToolTip1.Active = False
+                      f.Hide()
+                      f.ToolTip1.Active = True
+                  End Sub)
+    End Sub
 
     <Fact>
     Public Sub Start_LogujeUzytkownikaIUruchamiaProbnaWersje()
