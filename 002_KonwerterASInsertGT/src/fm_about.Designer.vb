@@ -26,7 +26,6 @@ Partial Class fm_about
         Me.lb_wersja = New System.Windows.Forms.Label
         Me.lb_licencja = New System.Windows.Forms.Label
         Me.lb_nip = New System.Windows.Forms.Label
-        Me.lb_demo = New System.Windows.Forms.Label
         Me.bt_ok = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
@@ -67,14 +66,6 @@ Partial Class fm_about
         Me.lb_nip.TabIndex = 3
         Me.lb_nip.Text = "NIP:"
         '
-        'lb_demo
-        '
-        Me.lb_demo.AutoSize = True
-        Me.lb_demo.Location = New System.Drawing.Point(14, 118)
-        Me.lb_demo.Name = "lb_demo"
-        Me.lb_demo.Size = New System.Drawing.Size(0, 13)
-        Me.lb_demo.TabIndex = 4
-        '
         'bt_ok
         '
         Me.bt_ok.Location = New System.Drawing.Point(297, 150)
@@ -92,7 +83,6 @@ Partial Class fm_about
         Me.CancelButton = Me.bt_ok
         Me.ClientSize = New System.Drawing.Size(384, 185)
         Me.Controls.Add(Me.bt_ok)
-        Me.Controls.Add(Me.lb_demo)
         Me.Controls.Add(Me.lb_nip)
         Me.Controls.Add(Me.lb_licencja)
         Me.Controls.Add(Me.lb_wersja)
@@ -112,6 +102,5 @@ Partial Class fm_about
     Friend WithEvents lb_wersja As System.Windows.Forms.Label
     Friend WithEvents lb_licencja As System.Windows.Forms.Label
     Friend WithEvents lb_nip As System.Windows.Forms.Label
-    Friend WithEvents lb_demo As System.Windows.Forms.Label
     Friend WithEvents bt_ok As System.Windows.Forms.Button
 End Class

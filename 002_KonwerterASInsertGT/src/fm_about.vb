@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The "O programie" box: the program's name and version, the licence holder and NIP as
-''' ReadLicense left them, and whether the program runs as a demo.
+''' ReadLicense left them.
 ''' </summary>
 Public Class fm_about
 
@@ -13,7 +13,6 @@ Public Class fm_about
         lb_wersja.Text = "Wersja: " & Form1.reg_proj_Wersja
         lb_licencja.Text = "Licencja dla: " & Form1.licnazwa
         lb_nip.Text = "NIP: " & Form1.oknip
-        lb_demo.Text = "Wersja demonstracyjna: " & If(Form1.demo, "tak", "nie")
         Me.ShowDialog()
     End Sub
 

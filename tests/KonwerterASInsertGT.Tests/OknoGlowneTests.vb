@@ -4,6 +4,7 @@ Imports System.Reflection
 Imports System.Threading
 
 Public Class OknoGlowneTests
+    Implements IClassFixture(Of SerweryKlasy)
 
     Private Shared Polaczenie As Wspolne_RALSAZA.StructBazaSQL_NonCOM
 
@@ -132,6 +133,7 @@ Public Class OknoGlowneTests
         Assert.NotNull(okno)
         Assert.Contains(Form1.reg_proj, teksty)
         Assert.Contains(teksty, Function(t) t.Contains(Form1.reg_proj_Wersja))
+        Assert.DoesNotContain(teksty, Function(t) t.StartsWith("Wersja demonstracyjna"))
         Assert.True(okno.IsDisposed)
     End Sub
 
