@@ -15,6 +15,7 @@ Public Module Dziecko
 End Module
 
 Public Class KoniecProgramuTests
+    Implements IClassFixture(Of SerweryKlasy)
 
     ''' <summary>Runs the program in a process of its own and returns the messages it showed.</summary>
     Private Function Uruchom(ByVal serwer As String, ByVal akcja As String) As String

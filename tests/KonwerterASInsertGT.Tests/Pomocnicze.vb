@@ -133,6 +133,14 @@ Public Module Pomocnicze
     End Function
 End Module
 
+''' <summary>For a test class whose stand-ins outlive its tests (IClassFixture): stops them after its last test.</summary>
+Public Class SerweryKlasy
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ZatrzymajSerwery()
+    End Sub
+End Class
+
 ''' <summary>
 ''' While it lives, a timer on the calling thread hands every window opened after its start to obsluga
 ''' once; message boxes are answered with Odpowiedz and their texts kept in Komunikaty.

@@ -88,7 +88,7 @@ Public Module Program
 End Module
 
 Public Class ProgramTests
-    Implements IDisposable
+    Implements IDisposable, IClassFixture(Of SerweryKlasy)
 
     ''' <summary>
     ''' After each test the main window is hidden with its balloon tips, so that nothing of it draws on
