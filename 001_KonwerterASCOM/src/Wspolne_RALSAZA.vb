@@ -581,7 +581,7 @@ Public Class Wspolne_RALSAZA
                 Case Daty2StrEnum.yyMMdd_kropka
                     ret = dt_tmp.ToString("yy.MM.dd")
                 Case Daty2StrEnum.DT2StrPolskaCzas
-                    ret = dt_tmp.ToString("yyyy/MM/dd hh:mm:ss")
+                    ret = dt_tmp.ToString("yyyy/MM/dd HH:mm:ss")
             End Select
         End If
         Return ret
@@ -1779,10 +1779,13 @@ Public Class Wspolne_RALSAZA
             If ShrinkFont = True Then
                 'a ile mogę zmiejszyć, żeby mieścił się w jednym wierszu
                 Do Until ev.Graphics.MeasureString(StringToPring, tempFont).Width <= MaxWidth
-                    tempFont = New Font(FontToPrint.FontFamily, tempFont.Size - 0.25, FontToPrint.Style, FontToPrint.Unit, FontToPrint.GdiCharSet)
+                    Dim mniejszy = New Font(FontToPrint.FontFamily, tempFont.Size - 0.25, FontToPrint.Style, FontToPrint.Unit, FontToPrint.GdiCharSet)
+                    If tempFont IsNot FontToPrint Then tempFont.Dispose()
+                    tempFont = mniejszy
                 Loop
             End If
             ev.Graphics.DrawString(StringToPring, tempFont, PBrush, PosX + If(CenterString, (MaxWidth - ev.Graphics.MeasureString(StringToPring, tempFont).Width) / 2, 0), PosY, New StringFormat())
+            If tempFont IsNot FontToPrint Then tempFont.Dispose()
             RetBool = True
         Catch ex As Exception
             Wspolne_RALSAZA.blad("Bład drukowania", ex)
@@ -2008,7 +2011,7 @@ Public Class Wspolne_RALSAZA
                     Dim TypPola As Integer
                     If Pozycje.Length > 0 Then
                         TypPola = RodzajPolaWlasnego
-                        If WartoscDomyslna = Nothing Then
+                        If WartoscDomyslna Is Nothing Then
                             DefValue = "NULL"
                         Else
                             DefValue = WartoscDomyslna.ToString
@@ -2019,15 +2022,24 @@ Public Class Wspolne_RALSAZA
                                 PwSQLSelect = "NULL"
                                 FormatPola = 0
                                 DefField = "pwp_DefData"
+                                If WartoscDomyslna IsNot Nothing Then
+                                    DefValue = dt2str(WartoscDomyslna, Daty2StrEnum.Dt2StrSQL)
+                                End If
                             Case PolaWlasneTypEnum.Flaga
                                 IdSlownika = 1059
                                 PwSQLSelect = "NULL"
                                 FormatPola = 0
                                 DefField = "pwp_DefFlaga"
+                                If WartoscDomyslna IsNot Nothing Then
+                                    DefValue = IIf(WartoscDomyslna, "1", "0")
+                                End If
                             Case PolaWlasneTypEnum.Kwota
                                 IdSlownika = 1059
                                 PwSQLSelect = "NULL"
                                 DefField = "pwp_DefKwota"
+                                If WartoscDomyslna IsNot Nothing Then
+                                    DefValue = CDec(WartoscDomyslna).ToString(Globalization.CultureInfo.InvariantCulture)
+                                End If
                                 If FormatPola < 0 OrElse FormatPola > 8 Then
                                     blad("Błędny format pola dla typu kwoty")
                                     Return -1

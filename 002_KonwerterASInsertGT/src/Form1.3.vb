@@ -281,6 +281,8 @@ Partial Public Class Form1
             'dodaj rekord do tabeli Rewizor
             Faktury.Rows.Add(dokRewGT)
             Import_FZ = bolImportOK
+        Else
+            For Each wierszVat As DataRow In FakturyPoz.Select("poz_DoDok_id=" & lngID) : FakturyPoz.Rows.Remove(wierszVat) : Next ' no VAT rows of a rejected document stay
         End If
     End Function
 

@@ -269,6 +269,8 @@ Partial Public Class Form1
             dok_row.Item("dok_WNT") = Zw
 
             Faktury.Rows.Add(dok_row)
+        Else
+            For Each wierszVat As DataRow In FakturyPoz.Select("poz_DoDok_id=" & id_Dok) : FakturyPoz.Rows.Remove(wierszVat) : Next ' no VAT rows of a rejected document stay
         End If
 
         Import_FS = ret

@@ -13,7 +13,7 @@ Partial Public Class Form1
         Dim dok_id As Integer, dok_rodzaj As String, dok_Numer As String, dok_NumerPozycji As String
         Dim XmlNode_Poz As System.Xml.XmlNode, XmlNode_Kontr As System.Xml.XmlNode, XmlNode_Szablon As System.Xml.XmlNode
         Dim dataczas As System.DateTime, dok_typ As Integer
-        Dim Wynik As Boolean, PrawidloweDane As Boolean
+        Dim Wynik As Boolean, PrawidloweDane As Boolean, IdPrawidlowe As Boolean
         Wynik = True 'założenie na wejściu że dobre dane
         PrawidloweDane = True
         dok_rodzaj = FindDataXmlAttribute(dokument, "RODZAJ").ToString.Trim
@@ -31,8 +31,10 @@ Partial Public Class Form1
             PrawidloweDane = False
             LogImport("Dokument: " & dok_Numer & " Błędna wartość ID. Import przerwany" & vbCrLf)
         End If
+        IdPrawidlowe = PrawidloweDane
         For Each XmlNode_Poz In dokument.ChildNodes 'przetworzenie wszystkich pozycji dokumentów 
             If XmlNode_Poz.Name = "POZYCJA" Then
+                PrawidloweDane = IdPrawidlowe ' each position is checked on its own
                 tmp = FindDataXmlAttribute(XmlNode_Poz, "KOD").ToString.Trim 'kod pozycji
                 dok_NumerPozycji = FindDataXmlAttribute(XmlNode_Poz, "NUMER").ToString.Trim 'numer pozycji, na wypadek błędnych danych
                 ' Each POZYCJA becomes a separate row: KASA_P as KP (type 17), KASA_M as KW (type
@@ -94,7 +96,7 @@ Partial Public Class Form1
                     NewRowDok("dok_WartNetto") = ValueArtNetto
                     NewRowDok("dok_WartBrutto") = ValueArtNetto
                     NewRowDok("dok_Koszt") = ValueArtNetto
-                    Faktury.Rows.Add(NewRowDok) 'dodanie dokumentu do DataTable
+                    If PrawidloweDane Then Faktury.Rows.Add(NewRowDok) 'dodanie dokumentu do DataTable
                 Else
                     PrawidloweDane = False
                     LogImport("Dokument: " + NewRowDok("dok_Rodzaj") + " " + NewRowDok("dok_numer") + " Błędna wartość Wartość. Import przerwany" + vbCrLf)
@@ -277,7 +279,7 @@ Partial Public Class Form1
                             Exit For
                         End If
                     Next
-                    If String.IsNullOrEmpty(kh_Symbol) Then ' zostaw pierwszego kupca
+                    If KHTypNowyTmp = -1 Then ' zostaw pierwszego kupca
                         kh_Symbol = CStr(firmyMini.Rows(0).Item("kh_symbol"))
                         KHTypNowyTmp = CInt(firmyMini.Rows(0).Item("kh_Rodzaj"))
                         Panstwo = CStr(firmyMini.Rows(0).Item("Panstwo"))

@@ -496,6 +496,7 @@ Partial Public Class Form1
     ' The writer is closed on both paths; after a failure the file keeps what was written so far.
     If Not pl Is Nothing Then pl.Close()
    Catch ex As Exception
+    blad("Wystąpił błąd przy zapisie dokumentów.", ex, Nothing, Nothing)
    End Try
 
    pg1.Visible = False

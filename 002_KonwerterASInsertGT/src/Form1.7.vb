@@ -388,6 +388,7 @@ Partial Public Class Form1
             Wspolne_RALSAZA.blad("Błąd przygotowania zapisu dokumentu kasowo/bankowego EPP", ex, Nothing, Nothing)
             ret = False
         End Try
+        If Not ret Then Return False ' no record is written from fields that could not be prepared
 
         Try
             sw.WriteLine("[NAGLOWEK]")

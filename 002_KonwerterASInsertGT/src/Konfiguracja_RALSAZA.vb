@@ -161,19 +161,19 @@ Public Class Konfiguracja_RALSAZA
 
             Try
                 Dim cmdIns As SqlCommand = New SqlCommand
-                ' Each text must not be Nothing here, or Trim throws and the whole save rolls
-                ' back. Values are trimmed and cut to the column sizes, 255 or 5000 characters, so
-                ' an over-long text is shortened rather than rejected.
-                cmdIns.Parameters.Add("@vc1", SqlDbType.VarChar).Value = Left(VStr1.Trim, 255)
-                cmdIns.Parameters.Add("@vc2", SqlDbType.VarChar).Value = Left(VStr2.Trim, 255)
-                cmdIns.Parameters.Add("@vc3", SqlDbType.VarChar).Value = Left(VStr3.Trim, 255)
-                cmdIns.Parameters.Add("@vc4", SqlDbType.VarChar).Value = Left(VStr4.Trim, 255)
-                cmdIns.Parameters.Add("@vc5", SqlDbType.VarChar).Value = Left(VStr5.Trim, 255)
-                cmdIns.Parameters.Add("@vc6", SqlDbType.VarChar).Value = Left(VStr6.Trim, 255)
-                cmdIns.Parameters.Add("@vc7", SqlDbType.VarChar).Value = Left(VStr7.Trim, 255)
-                cmdIns.Parameters.Add("@vc8", SqlDbType.VarChar).Value = Left(VStrL8.Trim, 5000)
-                cmdIns.Parameters.Add("@vc9", SqlDbType.VarChar).Value = Left(VStrL9.Trim, 5000)
-                cmdIns.Parameters.Add("@vc10", SqlDbType.VarChar).Value = Left(VStrL10.Trim, 5000)
+                ' A text that is Nothing (a NULL column loaded) is saved as "". Values are trimmed
+                ' and cut to the column sizes, 255 or 5000 characters, so an over-long text is
+                ' shortened rather than rejected.
+                cmdIns.Parameters.Add("@vc1", SqlDbType.VarChar).Value = Left(Trim(VStr1), 255)
+                cmdIns.Parameters.Add("@vc2", SqlDbType.VarChar).Value = Left(Trim(VStr2), 255)
+                cmdIns.Parameters.Add("@vc3", SqlDbType.VarChar).Value = Left(Trim(VStr3), 255)
+                cmdIns.Parameters.Add("@vc4", SqlDbType.VarChar).Value = Left(Trim(VStr4), 255)
+                cmdIns.Parameters.Add("@vc5", SqlDbType.VarChar).Value = Left(Trim(VStr5), 255)
+                cmdIns.Parameters.Add("@vc6", SqlDbType.VarChar).Value = Left(Trim(VStr6), 255)
+                cmdIns.Parameters.Add("@vc7", SqlDbType.VarChar).Value = Left(Trim(VStr7), 255)
+                cmdIns.Parameters.Add("@vc8", SqlDbType.VarChar).Value = Left(Trim(VStrL8), 5000)
+                cmdIns.Parameters.Add("@vc9", SqlDbType.VarChar).Value = Left(Trim(VStrL9), 5000)
+                cmdIns.Parameters.Add("@vc10", SqlDbType.VarChar).Value = Left(Trim(VStrL10), 5000)
                 ' Float values go into money columns, which keep four decimal places, so 1.23456
                 ' reads back as 1.2346.
                 cmdIns.Parameters.Add("@m1", SqlDbType.Float).Value = VMoney1
@@ -234,7 +234,7 @@ Public Class Konfiguracja_RALSAZA
     ''' <summary>
     ''' The ids arrive as Byte values, so they range from 0 to 255. If no row matches, the object
     ''' starts empty and the first save inserts one. If a row matches, its values are loaded. If the
-    ''' select fails, the table is created.
+    ''' select fails, the table is created when it is missing; an existing table is left as it is.
     ''' </summary>
     Sub New(ByVal pmyconn As SqlClient.SqlConnection, ByVal IdParam As Byte, ByVal IdProgram As Byte)
         ' konstruktor
@@ -344,10 +344,9 @@ Public Class Konfiguracja_RALSAZA
         ReDim Preserve stms(1)
         tmp_trans = mycon.BeginTransaction()
 
-        ' Any existing table is dropped before it is created, so all rows already stored are lost.
-        ' The constructor calls this only when its select reports failure.
-        stms(0) = "if exists (select * from sysobjects where id = object_id('[dbo].[ralsaza_konfiguracja]') and xtype = 'U')"
-        stms(0) &= "drop table [dbo].[ralsaza_konfiguracja]" & vbNewLine
+        ' The table is created only when it is missing: an existing one keeps its rows, its key
+        ' statement then fails and the whole batch is rolled back.
+        stms(0) = "if not exists (select * from sysobjects where id = object_id('[dbo].[ralsaza_konfiguracja]') and xtype = 'U')" & vbNewLine
         stms(0) &= "CREATE TABLE [dbo].[ralsaza_konfiguracja] ("
         stms(0) &= "[konf_id] [int] NOT NULL , "
         stms(0) &= "[konf_prgId] [int] NOT NULL , "

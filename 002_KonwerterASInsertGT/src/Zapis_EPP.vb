@@ -29,7 +29,7 @@ Public Class Zapis_EPP
         Dim tctw As Byte
 
         Dim pytanie As String
-        pytanie = "SELECT t.*, grk_Nazwa, " &
+        pytanie = "SELECT t.*, grt_Nazwa, " &
             "S.vat_Stawka as vat_StawkaSp, S.vat_Symbol as vat_SymbolSp, " &
             "Z.vat_Stawka as vat_StawkaZk, Z.vat_Symbol as vat_SymbolZk, " &
             "tc.* "
@@ -40,7 +40,7 @@ Public Class Zapis_EPP
             "INNER JOIN dbo.sl_StawkaVAT S ON S.vat_id=tw_IdVatSp " &
             "INNER JOIN dbo.sl_StawkaVAT Z ON Z.vat_id=tw_IdVatZak " &
             "LEFT JOIN dbo.tw_Cena tc ON tw_id=tc.tc_IdTowar " &
-            "LEFT JOIN dbo.sl_GrupaKh G ON tw_IdGrupa=grk_Id " &
+            "LEFT JOIN dbo.sl_GrupaTw G ON tw_IdGrupa=grt_Id " &
         "ORDER BY tw_symbol"
         stop_gt = sql_Select(myconn, stop_gt, sd_tw, pytanie, "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
         stop_gt = sql_Select(myconn, stop_gt, sd_kh, "SELECT kh_id, kh_symbol from kh__kontrahent", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
@@ -204,10 +204,9 @@ Public Class Zapis_EPP
             licz_rzedow = licz_rzedow + 1
             pg1.Value = pg_start + 30 + Int(licz_rzedow / licz_tak_nie * 5)
             rz_tw = sd_tw.Rows.Find(rzad("tw_id"))
-            If rz_tw Is Nothing = False AndAlso Not IsDBNull(rz_tw("grk_Nazwa")) Then
-                ' The group name is appended as it is, without ch34 quoting, followed by a
-                ' trailing comma.
-                SW.WriteLine(ch34(rz_tw("tw_symbol")) + "," + rz_tw("grk_Nazwa") + ",")
+            If rz_tw Is Nothing = False AndAlso Not IsDBNull(rz_tw("grt_Nazwa")) Then
+                ' The group name is quoted like every text field, followed by a trailing comma.
+                SW.WriteLine(ch34(rz_tw("tw_symbol")) + "," + ch34(rz_tw("grt_Nazwa")) + ",")
             End If
         Next
 
@@ -301,7 +300,7 @@ Public Class Zapis_EPP
         DataWAktualizacja = lewo("", 2)
         NIP_UE = lewo(rwp("pd_NIPUE"), 20)
         ' The last header field is 1 when an EU VAT number is present and 0 when it is not.
-        Nip_ue_wypelniony = IIf(String.IsNullOrEmpty(rwp("pd_NIPUE")) = True, 0, 1)
+        Nip_ue_wypelniony = IIf(String.IsNullOrEmpty(NIP_UE) = True, 0, 1)
 
         Try
             SW.WriteLine("[INFO]")
@@ -558,7 +557,7 @@ Public Class Zapis_EPP
             pg1.Value = pg_start + 20 + Int(licz_rzedow / licz_tak_nie * 10)
             rz_kh = sd_kh.Rows.Find(rzad("kh_id"))
             If rz_kh Is Nothing = False AndAlso Not IsDBNull(rz_kh("grk_Nazwa")) Then
-                SW.WriteLine(ch34(rz_kh("kh_symbol")) + "," + rz_kh("grk_Nazwa"))
+                SW.WriteLine(ch34(rz_kh("kh_symbol")) + "," + ch34(rz_kh("grk_Nazwa")))
             End If
         Next
 

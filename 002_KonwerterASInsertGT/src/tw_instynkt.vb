@@ -215,18 +215,17 @@ Public Class tw_instynkt
                     'backspace buton
                     If txtmem.Length > 0 Then
                         If sb_symbol.SelectedText.Length > 0 Then
-                            txtmem = sb_symbol.Text.Replace(sb_symbol.SelectedText, "")
+                            txtmem = sb_symbol.Text.Remove(sb_symbol.SelectionStart, sb_symbol.SelectionLength)
                         Else
-                            ' With no selection, backspace drops the last character of the trimmed
-                            ' text.
-                            txtmem = Microsoft.VisualBasic.Left(sb_symbol.Text.Trim, sb_symbol.Text.Trim.Trim.Length - 1)
+                            ' With no selection, backspace drops the character before the caret.
+                            txtmem = sb_symbol.Text.Remove(Math.Max(sb_symbol.SelectionStart - 1, 0), Math.Min(sb_symbol.SelectionStart, 1))
                         End If
                     Else
                         txtmem = ""
                     End If
                 Else
-                    'normalny znak
-                    txtmem = sb_symbol.Text & e.KeyChar.ToString
+                    'normalny znak: replaces the selection, or goes in at the caret
+                    txtmem = sb_symbol.Text.Remove(sb_symbol.SelectionStart, sb_symbol.SelectionLength).Insert(sb_symbol.SelectionStart, e.KeyChar.ToString)
                 End If
                 instynkt(txtmem)
             End If 'test czy to liczby ...

@@ -31,8 +31,9 @@ Public Class Statement
 End Class
 
 Public Module Translate
-    ' if exists (select * from sysobjects where id = object_id('T') and xtype = 'U') drop table T
-    Private ReadOnly DropIfExists As New Regex("if\s+exists\s*\(\s*select\s+\*\s+from\s+(\[?dbo\]?\.)?\[?sysobjects\]?\s+where\s+id\s*=\s*object_id\s*\(\s*N?'[^']*'\s*\)\s+and\s+\[?xtype\]?\s*=\s*N?'U'\s*\)\s*drop\s+table\s+", RegexOptions.IgnoreCase)
+    ' if exists (select * from sysobjects where id = object_id('T') and xtype = 'U') drop table T, and
+    ' if not exists (…) create table T
+    Private ReadOnly DropIfExists As New Regex("if\s+(not\s+)?exists\s*\(\s*select\s+\*\s+from\s+(\[?dbo\]?\.)?\[?sysobjects\]?\s+where\s+id\s*=\s*object_id\s*\(\s*N?'[^']*'\s*\)\s+and\s+\[?xtype\]?\s*=\s*N?'U'\s*\)\s*(drop|create)\s+table\s+", RegexOptions.IgnoreCase)
     Private ReadOnly AddPrimaryKey As New Regex("^\s*ALTER\s+TABLE\s+(\S+)\s+ADD\s+CONSTRAINT\s+(\S+)\s+(?:PRIMARY\s+KEY|UNIQUE)\s*(?:NONCLUSTERED|CLUSTERED)?\s*\(([^)]*)\)", RegexOptions.IgnoreCase)
     Private ReadOnly OnPrimary As New Regex("\bON\s+PRIMARY\b", RegexOptions.IgnoreCase)
     Private ReadOnly TextType As New Regex("\b(n?varchar|n?char|n?text)\b(\s*\(\s*(\d+|max)\s*\))?", RegexOptions.IgnoreCase)
@@ -95,7 +96,7 @@ Public Module Translate
                         If cur.Sig.Count > 0 Then list.Add(cur)
                         cur = New Statement
                     End Sub
-        For Each t In Lex(DropIfExists.Replace(sql, "DROP TABLE IF EXISTS "))
+        For Each t In Lex(DropIfExists.Replace(sql, Function(m) m.Groups(3).Value.ToUpper() & " TABLE IF " & m.Groups(1).Value.ToUpper() & "EXISTS "))
             If t.Kind = "p"c AndAlso t.Text = ";" AndAlso depth = 0 Then flush() : Continue For
             If t.Text = "(" Then depth += 1
             If t.Text = ")" Then depth -= 1

@@ -31,7 +31,9 @@ Public Class InstynktTests
     Private Shared Sub Wpisz(ByVal t As tw_instynkt, ByVal pole As TextBox, ByVal tekst As String)
         For Each z In tekst
             t.InstynktKeyPress(New KeyPressEventArgs(z)) ' KeyPress comes before the box takes the key
-            pole.Text = If(z = ChrW(8), pole.Text.Remove(pole.Text.Length - 1), pole.Text & z)
+            ' Then the box takes it: a key replaces the selection, backspace with none removes the character before the caret.
+            If z = ChrW(8) AndAlso pole.SelectionLength = 0 AndAlso pole.SelectionStart > 0 Then pole.Select(pole.SelectionStart - 1, 1)
+            pole.SelectedText = If(z = ChrW(8), "", CStr(z))
         Next
     End Sub
 
@@ -71,12 +73,24 @@ Public Class InstynktTests
             Assert.Equal({1}, t.Zatwierdzone)
 
             Wpisz(t, symbol, "x")
-            Assert.False(lista.Visible) ' nothing matches KAWA-500x
+            Assert.False(lista.Visible) ' nothing matches with an x in the symbol
             Wpisz(t, symbol, ChrW(8)) ' backspace: KAWA-500 again
             Assert.True(lista.Visible)
             Klawisz(t, Keys.Escape)
             Assert.Equal("", symbol.Text)
             Assert.False(lista.Visible)
+
+            ' The search takes the text the box will show: a key over a selection replaces it, and
+            ' backspace removes the selected span alone.
+            symbol.Text = "KAWA-500"
+            symbol.SelectAll()
+            Wpisz(t, symbol, "k")
+            Assert.Equal(2, lista.Items.Count)
+            symbol.Text = "KAWA"
+            symbol.Select(3, 1)
+            Wpisz(t, symbol, ChrW(8))
+            Assert.Equal({"KAWA-500 - Kawa mielona 500 g"}, lista.Items.Cast(Of String)())
+            Klawisz(t, Keys.Escape)
 
             ' The derived form's hooks: F2 hands back a product that is then shown, F3 acts only on
             ' a found symbol, an empty answer to Insert changes nothing.

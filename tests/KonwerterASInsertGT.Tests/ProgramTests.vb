@@ -186,6 +186,12 @@ Public Class ProgramTests
                       Assert.Equal("MEGA-ODB", Wiersz(f, "WZ 1/2016")("kh_symbol"))
                       Assert.Equal(125.5D, CDec(Wiersz(f, "PZ 1/2016")("dok_WartNetto")))
                       Assert.Equal(New Date(2016, 2, 10), Wiersz(f, "KFZ 1/2016")("dok_DataWystawKor"))
+                      ' A bad cash position is left out alone; the next one keeps its date, and of the two
+                      ' contractors with its NIP and neither type 0, the first is taken.
+                      Assert.Contains("KP RK 1/2016 - 0 Błędna wartość Data", log)
+                      Assert.DoesNotContain("RK 1/2016 - 2 Błędna", log)
+                      Assert.Equal(New Date(2016, 2, 6), Wiersz(f, "RK 1/2016 - 2")("dok_DataWystaw"))
+                      Assert.Equal("MEGA-DOST", Wiersz(f, "RK 1/2016 - 2")("kh_symbol"))
                       Assert.True(f.lb_wygeneruj.Visible)
                       Assert.False(f.bt_PrzerwijImport.Visible)
                   End Sub)

@@ -52,6 +52,12 @@ Public Class SqlTests
         Assert.True(k2.WriteConfig())
         Assert.True(Wspolne_RALSAZA.sql_Select(c, True, dt, "SELECT konf_str1 FROM ralsaza_konfiguracja"))
         Assert.Equal("HURTEX", dt.Rows.Cast(Of DataRow)().Single()("konf_str1"))
+        ' A row with a NULL text loads and saves again.
+        Assert.True(Wspolne_RALSAZA.sql_Exec(c, True, "UPDATE ralsaza_konfiguracja SET konf_str3=NULL"))
+        Using o As New Okna()
+            Assert.True(New Konfiguracja_RALSAZA(c, 0, 5).WriteConfig())
+            Assert.Empty(o.Komunikaty)
+        End Using
     End Sub
 
     <Fact>

@@ -22,6 +22,18 @@ Public Class WspolneTests
         Assert.True(CzyIstniejePoleWlase(Conn, PolaWlasneTypEnum.Tekst, "Nr rejestracyjny", fs))
         Assert.False(CzyIstniejePoleWlase(Conn, PolaWlasneTypEnum.Liczba, "Nr rejestracyjny", fs))
         Assert.Equal("pwd_Tekst03", ZnajdzWolnePoleWlasne(Conn, PolaWlasneTypEnum.Tekst, fs))
+        ' Defaults of an amount, a date and a flag are written as SQL values; False is kept, not NULL.
+        Dim wartosc As Object = Nothing
+        Using o As New Okna()
+            Assert.True(ZalozPoleWlasne(Conn, PolaWlasneTypEnum.Kwota, "Rabat", "", fs, False, PominacPytanie:=True, WartoscDomyslna:=12.5D) > 0)
+            Assert.True(ZalozPoleWlasne(Conn, PolaWlasneTypEnum.Data, "Przegląd", "", fs, False, PominacPytanie:=True, WartoscDomyslna:=#3/5/2024#) > 0)
+            Assert.True(ZalozPoleWlasne(Conn, PolaWlasneTypEnum.Flaga, "Gotówka", "", fs, False, PominacPytanie:=True, WartoscDomyslna:=False) > 0)
+            Assert.Empty(o.Komunikaty)
+        End Using
+        Assert.True(sql_Select_Value(Conn, True, wartosc, "SELECT pwp_DefKwota FROM pw_Pole WHERE pwp_Nazwa='Rabat'", "pwp_DefKwota"))
+        Assert.Equal(12.5D, CDec(wartosc))
+        Assert.True(sql_Select_Value(Conn, True, wartosc, "SELECT pwp_DefFlaga FROM pw_Pole WHERE pwp_Nazwa='Gotówka'", "pwp_DefFlaga"))
+        Assert.False(CBool(wartosc))
         Using o As New Okna()
             Assert.Equal(-2, ZalozPoleWlasne(Conn, PolaWlasneTypEnum.Tekst, "Nr rejestracyjny", "", fs, False, PominacPytanie:=True))
             Assert.Contains("istnieje", o.Komunikaty.Single())
@@ -119,6 +131,7 @@ Public Class WspolneCzysteTests
         Assert.Equal("20240305000000", dt2str(d, Daty2StrEnum.Dt2StrEPP))
         Assert.Equal("'2024/03/05'", dt2str(d, Daty2StrEnum.Dt2StrSQL))
         Assert.Equal("'2024/03/05 15:04:05'", dt2str(d, Daty2StrEnum.Dt2StrSQLCzas))
+        Assert.Equal("2024.03.05 15:04:05", dt2str(d, Daty2StrEnum.DT2StrPolskaCzas))
         Assert.Equal("05.03.24", dt2str(d, Daty2StrEnum.Dt2StrNimiecki))
         Assert.Equal("24.03.05", dt2str(d, Daty2StrEnum.yyMMdd_kropka))
         Assert.Equal("", dt2str(DBNull.Value))

@@ -52,9 +52,8 @@ Public Class ZapisEppTests
         Assert.Equal("""HERB-100"",""Specjalna"",8.0000,8.4000,29.0300,22.5000,1.8000", cennik(5))
 
         Assert.Equal({"""KAWA-500"",""Promocja""", """KAWA-500"",""Nowość""", """HERB-100"",""Bez glutenu"""}, Sekcja(linie, "CECHYTOWAROW"))
-        ' One group line per product with a group, the name unquoted, with a trailing comma.
-        Assert.Equal({"""KAWA-500"",", """HERB-100"","}, Sekcja(linie, "GRUPYTOWAROW").Select(Function(l) l.Substring(0, l.IndexOf(",") + 1)))
-        Assert.All(Sekcja(linie, "GRUPYTOWAROW"), Sub(l) Assert.EndsWith(",", l))
+        ' One group line per product with a group: its product group's name, quoted, with a trailing comma.
+        Assert.Equal({"""KAWA-500"",""Artykuły spożywcze"",", """HERB-100"",""Artykuły spożywcze"","}, Sekcja(linie, "GRUPYTOWAROW"))
     End Sub
 
     <Fact>
@@ -78,7 +77,7 @@ Public Class ZapisEppTests
         Assert.Equal("0,""HURTEX"",""Hurtex Sp. z o.o."",""Hurtex Spółka z ograniczoną odpowiedzialnością"",""Warszawa"",""02-495"",""ul. Hurtowa 5"",""951-234-56-75"",""012345678"",""22 555 10 20"",,,""biuro@hurtex.example"",""www.hurtex.example"",""Piotr Zieliński"",""201"",""202"",""Jan Kowalski"",,,,,,,,""PKO BP S.A."",""12 1020 1026 0000 1102 0123 4567"",""Polska"",,0", kh(0))
         Assert.StartsWith("0,""MULLER"",""Müller Handel GmbH"",", kh(1))
         Assert.EndsWith(",""Deutsche Bank AG"",""DE89 3704 0044 0532 0130 00"",""Niemcy"",""DE"",1", kh(1))
-        Assert.Equal({"""HURTEX"",Odbiorcy hurtowi", """MULLER"",Klienci zagraniczni"}, Sekcja(linie, "GRUPYKONTRAHENTOW"))
+        Assert.Equal({"""HURTEX"",""Odbiorcy hurtowi""", """MULLER"",""Klienci zagraniczni"""}, Sekcja(linie, "GRUPYKONTRAHENTOW"))
         Assert.Equal({"""HURTEX"",""VIP""", """HURTEX"",""Płatnik terminowy""", """MULLER"",""Eksport"""}, Sekcja(linie, "CECHYKONTRAHENTOW"))
         Assert.DoesNotContain(linie, Function(l) l.Contains("JEDNORAZOWY"))
     End Sub
@@ -94,6 +93,8 @@ Public Class ZapisEppTests
         Assert.Equal({"[INFO]", """1.05"",3,1250,""Konwerter AS"",""PLIK"",""Firma Demonstracyjna Sp. z o.o."",""Firma Demonstracyjna Spółka z ograniczoną odpowiedzialnością"",""Warszawa"",""00-001"",""ul. Przykładowa 1"",""774-123-45-68"",""MAG"",""Magazyn główny"",""Magazyn główny firmy"",""001"",1,20240301000000,20240331000000,""Konwerter AS""," & Date.Today.ToString("yyyyMMdd") & "000000,""Polska"",,""PL7741234568"",1", ""}, linie)
 
         rwp("pd_NIPUE") = "" ' no EU VAT number: empty field, flag 0
+        Assert.EndsWith(",""Polska"",,,0", Zapisz(Function(sw) Zapis_EPP.zapisz_naglowek_epp(sw, rwp, mag.Rows(0), #3/1/2024#, #3/31/2024#, "Konwerter AS"), ok)(1))
+        rwp("pd_NIPUE") = DBNull.Value ' none stored
         Assert.EndsWith(",""Polska"",,,0", Zapisz(Function(sw) Zapis_EPP.zapisz_naglowek_epp(sw, rwp, mag.Rows(0), #3/1/2024#, #3/31/2024#, "Konwerter AS"), ok)(1))
     End Sub
 
