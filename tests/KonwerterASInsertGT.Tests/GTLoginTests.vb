@@ -1,4 +1,4 @@
-' GT_Login as WyborBazy (Form1.6.vb) calls it, over the stand-in's demo company database.
+' GT_Login as WyborBazy (Form1.StartIGenerowanieEPP.vb) calls it, over the stand-in's demo company database.
 Public Class GTLoginTests
     Implements IDisposable
 

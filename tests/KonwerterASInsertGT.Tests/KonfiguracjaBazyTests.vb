@@ -1,4 +1,4 @@
-' fm_konfiguracja_bazy as WyborBazy (Form1.6.vb) calls it, driven through its controls.
+' fm_konfiguracja_bazy as WyborBazy (Form1.StartIGenerowanieEPP.vb) calls it, driven through its controls.
 Public Class KonfiguracjaBazyTests
     Implements IDisposable
 
