@@ -23,19 +23,19 @@ Partial Public Class Form1
 
         Dim ret = True
         Dim ruchGosp As String = ""
-        Dim idDok As Integer
-        Dim seria As String = ""
+        Dim typDok As Integer
+        Dim numerKor As String = ""
         Dim numerDokumentu As String = ""
         Dim sz As String = ""
-        Dim np As String = ""
-        Dim lp As String = ""
+        Dim kodPocztowy As String = ""
+        Dim nazwaPelna As String = ""
         Dim nip As String = ""
         Dim nazwa As String = ""
         Dim adres As String = ""
         Dim miasto As String = ""
-        Dim kod As String = ""
+        Dim symbolKh As String = ""
         Dim formaPl As String = ""
-        Dim nrEwid As String = "PLN"
+        Dim waluta As String = "PLN"
         Dim dataWyst As String = ""
         Dim dataOperacji As String = ""
         Dim dataWplywu As String = ""
@@ -45,12 +45,12 @@ Partial Public Class Form1
         Dim kraj As String = "Polska"
         Dim kodKraj As String = "PL"
         Dim dokEU As String = "0"
-        Dim stawka As Decimal
-        Dim stawka_toast As Decimal
-        Dim stawka_toast1 As Decimal
-        Dim kosztTransp As Decimal
-        Dim stawka_R0 As Decimal
-        Dim stawka_zapl As Decimal
+        Dim wartNetto As Decimal
+        Dim wartVat As Decimal
+        Dim wartBrutto As Decimal
+        Dim koszt As Decimal
+        Dim doZaplaty As Decimal
+        Dim zaplacono As Decimal
         Dim kurs As Decimal = 1
         Dim mnoznik As Integer = 1
         Dim anp As Integer = 0
@@ -61,28 +61,28 @@ Partial Public Class Form1
         Dim pusta As Boolean = False
         Dim dataKor As String = ""
         Try
-            idDok = rw("dok_Typ")
+            typDok = rw("dok_Typ")
             ' Null amounts are written as 0 instead of failing the document.
-            stawka = IIf(IsDBNull(rw("dok_WartNetto")), 0, rw("dok_WartNetto"))
-            stawka_toast = IIf(IsDBNull(rw("dok_WartVAT")), 0, rw("dok_WartVAT"))
-            stawka_toast1 = IIf(IsDBNull(rw("dok_WartBrutto")), 0, rw("dok_WartBrutto"))
-            kosztTransp = IIf(IsDBNull(rw("dok_Koszt")), 0, rw("dok_Koszt"))
+            wartNetto = IIf(IsDBNull(rw("dok_WartNetto")), 0, rw("dok_WartNetto"))
+            wartVat = IIf(IsDBNull(rw("dok_WartVAT")), 0, rw("dok_WartVAT"))
+            wartBrutto = IIf(IsDBNull(rw("dok_WartBrutto")), 0, rw("dok_WartBrutto"))
+            koszt = IIf(IsDBNull(rw("dok_Koszt")), 0, rw("dok_Koszt"))
             ' The gross total is also written as the amount due, and for cash payments as the
             ' amount paid.
-            stawka_R0 = stawka_toast1
+            doZaplaty = wartBrutto
 
-            stawka_zapl = 0
+            zaplacono = 0
             ' Every turnover document is exported in PLN at rate 1, whatever the earlier defaults
             ' were.
-            nrEwid = "PLN"
+            waluta = "PLN"
             kurs = 1
 
-            kod = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_symbol").ToString.Trim)
+            symbolKh = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_symbol").ToString.Trim)
             nazwa = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
-            lp = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
+            nazwaPelna = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
             adres = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_adres").ToString.Trim)
             miasto = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_miasto").ToString.Trim)
-            np = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_kodPocztowy").ToString.Trim)
+            kodPocztowy = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_kodPocztowy").ToString.Trim)
             dataWyst = Zapis_EPP.dateconv(rw("dok_DataWystaw"))
             dataOperacji = Zapis_EPP.dateconv(rw("dok_dataOperacji"))
             ' The tax number is normalised by uppercasing it and removing "NIP", ":", "|" and
@@ -112,13 +112,13 @@ Partial Public Class Form1
             dataTermin = Zapis_EPP.dateconv(rw("dok_dataTermin"))
             ' If there is no due date, the issue date is used instead.
             If String.IsNullOrEmpty(dataTermin) Then dataTermin = Zapis_EPP.dateconv(rw("dok_DataWystaw"))
-            If lp = "" Then lp = nazwa
+            If nazwaPelna = "" Then nazwaPelna = nazwa
 
             opis2 = ""
             dataWplywu = ""
 
             ruchGosp = rw("dok_Rodzaj")
-            seria = Zapis_EPP.TxtConvert(pll, "WIN", rw("dok_numerKor").ToString.Trim)
+            numerKor = Zapis_EPP.TxtConvert(pll, "WIN", rw("dok_numerKor").ToString.Trim)
             ' A null correction date becomes empty. Only types 5, 6 and 14 replace an empty one
             ' with the issue date.
             dataKor = IIf(IsDBNull(rw("dok_DataWystawKor")), "", Zapis_EPP.dateconv(rw("dok_DataWystawKor")))
@@ -126,15 +126,15 @@ Partial Public Class Form1
             ' A payment form containing "GOTÓWKA" in any letter case marks the full gross as
             ' already paid. For any other form, the paid amount stays 0.
             If formaPl.Trim.ToUpper.Contains("GOTÓWKA") Then
-                stawka_zapl = stawka_R0
+                zaplacono = doZaplaty
             End If
 
-            Select Case idDok
+            Select Case typDok
 
             '[ FV ]
             '1,Faktura VAT,FV_DOK
 
-                Case 1
+                Case tw_instynkt.GTTypDok.FZ
                     pusta = False
                     ' If there is no received date, the issue date is used instead.
                     dataWplywu = IIf(IsDBNull(rw("dok_dataOtrzymania")), Zapis_EPP.dateconv(rw("dok_DataWystaw")), Zapis_EPP.dateconv(rw("dok_dataOtrzymania")))
@@ -147,7 +147,7 @@ Partial Public Class Form1
 
             '[ EW2 (FVZ) ]
             '3,Faktura otrzymana VAT,FVZ,Dokument otrzymanej Faktury VAT - Purchase Invoice
-                Case 3
+                Case tw_instynkt.GTTypDok.RZ
                     pusta = False
                     dataWplywu = IIf(IsDBNull(rw("dok_dataOtrzymania")), Zapis_EPP.dateconv(rw("dok_DataWystaw")), Zapis_EPP.dateconv(rw("dok_dataOtrzymania")))
                     opis2 = IIf(IsDBNull(rw("dok_numerOrg")), "", rw("dok_numerOrg").ToString.Trim)
@@ -156,7 +156,7 @@ Partial Public Class Form1
 
             '[ WP (PA) ]
             '2,Paragon,PA                           Sales receipt - Paragon
-                Case 2
+                Case tw_instynkt.GTTypDok.FS
                     pusta = False
                     '[/ WP (PA) ]
 
@@ -170,14 +170,14 @@ Partial Public Class Form1
 
             '[ FVB ]
             '21,Faktura VAT RR,FVB
-                Case 21
+                Case tw_instynkt.GTTypDok.PA
                     pusta = False
                     '[/ FVB ]
 
             '[ Pobrania za granicę ]
             '10,Wydanie zewnêtrzne,WZ,Magazynowy dokument wydania zewnętrznego - External Release Document
             '11,Przyjêcie wewnêtrzne,PW,Magazynowy dokument przyjęcia wewnętrznego - Internal Release Document
-                Case 10, 11
+                Case tw_instynkt.GTTypDok.PZ, tw_instynkt.GTTypDok.WZ
                     ' Types 10 and 11 are written with an empty content section and a multiplier
                     ' of 0.
                     pusta = True
@@ -185,35 +185,35 @@ Partial Public Class Form1
                     '[/ Pobrania za granicę ]
 
             '[FZ]
-                Case 5
+                Case tw_instynkt.GTTypDok.KFZ
                     pusta = False
-                    If String.IsNullOrEmpty(seria) Then seria = "(brak numeru)"
+                    If String.IsNullOrEmpty(numerKor) Then numerKor = "(brak numeru)"
                     If String.IsNullOrEmpty(dataKor) Then dataKor = dataWyst
                     dataWplywu = IIf(IsDBNull(rw("dok_dataOtrzymania")), Zapis_EPP.dateconv(rw("dok_DataWystaw")), Zapis_EPP.dateconv(rw("dok_dataOtrzymania")))
                     opis2 = IIf(IsDBNull(rw("dok_numerOrg")), "", rw("dok_numerOrg").ToString.Trim)
                     If String.IsNullOrEmpty(opis2) Then opis2 = numerDokumentu & " (nr wewn)"
 
             '[ BMZ]
-                Case 6
+                Case tw_instynkt.GTTypDok.KFS
                     pusta = False
-                    If String.IsNullOrEmpty(seria) Then seria = "(brak numeru)"
+                    If String.IsNullOrEmpty(numerKor) Then numerKor = "(brak numeru)"
                     If String.IsNullOrEmpty(dataKor) Then dataKor = dataWyst
 
             '[ BPZ ]
-                Case 14
+                Case tw_instynkt.GTTypDok.ZW
                     pusta = False
-                    If String.IsNullOrEmpty(seria) Then seria = "(brak numeru)"
+                    If String.IsNullOrEmpty(numerKor) Then numerKor = "(brak numeru)"
                     If String.IsNullOrEmpty(dataKor) Then dataKor = dataWyst
 
             '[ BMW ]
-                Case 4
+                Case tw_instynkt.GTTypDok.RS
                 ' These types keep the defaults: content lines are written, there is no received
                 ' date, and opis2 is empty.
                 Case 7
                 Case 8
-                Case 9
-                Case 12
-                Case 13
+                Case tw_instynkt.GTTypDok.MM
+                Case tw_instynkt.GTTypDok.PW
+                Case tw_instynkt.GTTypDok.RW
             End Select
 
         Catch ex As Exception
@@ -221,30 +221,30 @@ Partial Public Class Form1
             ret = False
         End Try
 
-        Dim tnt As String
+        Dim kodWnt As String
         Try
             ' Maps dok_WNT to the exported code: 0 gives 0, 1 gives 2, 2 gives 12. A null value,
             ' any other value, or an error reading the column gives 0.
             If Not IsDBNull(rw("dok_WNT")) Then
-                tnt = rw("dok_WNT")
+                kodWnt = rw("dok_WNT")
             Else
-                tnt = 0
+                kodWnt = 0
             End If
-            Select Case tnt
+            Select Case kodWnt
                 Case 0
-                    tnt = 0
+                    kodWnt = 0
                 Case 1
-                    tnt = 2
+                    kodWnt = 2
                 Case 2
-                    tnt = 12
+                    kodWnt = 12
                 Case Else
-                    tnt = 0
+                    kodWnt = 0
             End Select
         Catch ex As Exception
-            tnt = 0
+            kodWnt = 0
         End Try
 
-        Dim sl As String
+        Dim bladZawartosci As String
         Try
             ' The header fields are positional. Adding or removing a field, or a comma, shifts
             ' every field after it, so the literal commas and fixed values here must stay in step
@@ -252,25 +252,25 @@ Partial Public Class Form1
             If ret Then
                 sw.WriteLine("[NAGLOWEK]")
                 sw.Write(Zapis_EPP.StringsLeftEPP(ruchGosp, 3) & "," & "1,0," & wartoscDok.ToString & "," & Zapis_EPP.StringsLeftEPP(opis2, 20) & ",,")
-                sw.Write(Zapis_EPP.StringsLeftEPP(numerDokumentu, 30) & "," & Zapis_EPP.StringsLeftEPP(seria, 30) & "," & dataKor & ",,")
+                sw.Write(Zapis_EPP.StringsLeftEPP(numerDokumentu, 30) & "," & Zapis_EPP.StringsLeftEPP(numerKor, 30) & "," & dataKor & ",,")
                 ' Apostrophes are removed from the name and, below, from the city and address
                 ' before writing.
-                sw.Write(Zapis_EPP.StringsLeftEPP(sz, 3) & "," & Zapis_EPP.StringsLeftEPP(kod, 20) & "," & Zapis_EPP.StringsLeftEPP(nazwa.Replace("'", ""), 40) & "," & Zapis_EPP.StringsLeftEPP(lp.Replace("'", ""), 255) & ",")
-                sw.Write(Zapis_EPP.StringsLeftEPP(miasto.Replace("'", ""), 30) & "," & Zapis_EPP.StringsLeftEPP(np, 6) & "," & Zapis_EPP.StringsLeftEPP(adres.Replace("'", ""), 50) & ",")
+                sw.Write(Zapis_EPP.StringsLeftEPP(sz, 3) & "," & Zapis_EPP.StringsLeftEPP(symbolKh, 20) & "," & Zapis_EPP.StringsLeftEPP(nazwa.Replace("'", ""), 40) & "," & Zapis_EPP.StringsLeftEPP(nazwaPelna.Replace("'", ""), 255) & ",")
+                sw.Write(Zapis_EPP.StringsLeftEPP(miasto.Replace("'", ""), 30) & "," & Zapis_EPP.StringsLeftEPP(kodPocztowy, 6) & "," & Zapis_EPP.StringsLeftEPP(adres.Replace("'", ""), 50) & ",")
                 sw.Write(Zapis_EPP.StringsLeftEPP(nip, 20) & "," & Zapis_EPP.StringsLeftEPP(szablonId, 30) & "," & Zapis_EPP.StringsLeftEPP(szablonNazwa, 50) & ",,")
                 sw.Write(dataWyst & "," & dataOperacji & "," & dataWplywu)
                 sw.Write(",1,1,""Cena ostanitej dost."",")
-                sw.Write(Zapis_EPP.NFormat(stawka) & "," & Zapis_EPP.NFormat(stawka_toast) & "," & Zapis_EPP.NFormat(stawka_toast1) & "," & Zapis_EPP.NFormat(kosztTransp) & ",,0.0000," & Zapis_EPP.StringsLeftEPP(formaPl, 30) & ",")
-                sw.Write(dataTermin & "," & Zapis_EPP.NFormat(stawka_zapl) & "," & Zapis_EPP.NFormat(stawka_R0) & ",0,0," & mnoznik.ToString & "," & anp.ToString & ",""Szef"",""Szef"",,0.0000,0.0000,")
-                sw.Write(Zapis_EPP.StringsLeftEPP(nrEwid, 3) & "," & Zapis_EPP.NFormat(kurs) & ",,,,," & "0,0," & tnt.ToString & "," & Zapis_EPP.StringsLeftEPP(sz, 50) & "," & Zapis_EPP.NFormat(wartoscDod) & "," & Zapis_EPP.StringsLeftEPP(sz, 50) & "," & Zapis_EPP.NFormat(vatDod) & ",")
+                sw.Write(Zapis_EPP.NFormat(wartNetto) & "," & Zapis_EPP.NFormat(wartVat) & "," & Zapis_EPP.NFormat(wartBrutto) & "," & Zapis_EPP.NFormat(koszt) & ",,0.0000," & Zapis_EPP.StringsLeftEPP(formaPl, 30) & ",")
+                sw.Write(dataTermin & "," & Zapis_EPP.NFormat(zaplacono) & "," & Zapis_EPP.NFormat(doZaplaty) & ",0,0," & mnoznik.ToString & "," & anp.ToString & ",""Szef"",""Szef"",,0.0000,0.0000,")
+                sw.Write(Zapis_EPP.StringsLeftEPP(waluta, 3) & "," & Zapis_EPP.NFormat(kurs) & ",,,,," & "0,0," & kodWnt.ToString & "," & Zapis_EPP.StringsLeftEPP(sz, 50) & "," & Zapis_EPP.NFormat(wartoscDod) & "," & Zapis_EPP.StringsLeftEPP(sz, 50) & "," & Zapis_EPP.NFormat(vatDod) & ",")
                 sw.WriteLine(Zapis_EPP.StringsLeftEPP(kraj, 50) & "," & Zapis_EPP.StringsLeftEPP(kodKraj, 2) & "," & dokEU)
                 sw.WriteLine("")
                 ' The content block must follow the header and its blank line directly. A
                 ' non-empty return value means the content write failed, so the whole document
                 ' counts as failed.
-                sl = zapisz_zawartosc(sw, rw, pusta)
-                If sl.Trim.Length > 0 Then
-                    Wspolne_RALSAZA.blad("Wystąpił błąd przy zapisie dokumentu (zawartość VAT): " & numerDokumentu & " Opis błędu: " & sl, Nothing, Nothing, Nothing)
+                bladZawartosci = zapisz_zawartosc(sw, rw, pusta)
+                If bladZawartosci.Trim.Length > 0 Then
+                    Wspolne_RALSAZA.blad("Wystąpił błąd przy zapisie dokumentu (zawartość VAT): " & numerDokumentu & " Opis błędu: " & bladZawartosci, Nothing, Nothing, Nothing)
                     ret = False
                 End If
             End If
@@ -332,13 +332,13 @@ Partial Public Class Form1
         Dim ret = True
         Dim ruchGosp As String = ""
         Dim numerDokumentu As String = ""
-        Dim np As String = ""
-        Dim lp As String = ""
+        Dim kodPocztowy As String = ""
+        Dim nazwaPelna As String = ""
         Dim nip As String = ""
         Dim nazwa As String = ""
         Dim adres As String = ""
         Dim miasto As String = ""
-        Dim kod As String = ""
+        Dim symbolKh As String = ""
         Dim dataWyst As String = ""
         Dim opis2 As String = ""
         Dim szablonId As String = ""
@@ -348,20 +348,20 @@ Partial Public Class Form1
         Dim kraj As String = "Polska"
         Dim kodKraj As String = "PL"
         Dim dokEU As String = "0"
-        Dim idDok As Integer
+        Dim typDok As Integer
         Dim wartoscDok As Decimal
-        Dim stawka As Decimal
+        Dim wartBrutto As Decimal
         Try
-            idDok = rw("dok_Typ")
+            typDok = rw("dok_Typ")
             ' Unlike the turnover export, a null gross is not replaced by 0 here. The cast fails
             ' and the error is reported by the catch below.
-            stawka = rw("dok_WartBrutto")
-            kod = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_symbol").ToString.Trim)
+            wartBrutto = rw("dok_WartBrutto")
+            symbolKh = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_symbol").ToString.Trim)
             nazwa = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
-            lp = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
+            nazwaPelna = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nazwa").ToString.Trim)
             adres = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_adres").ToString.Trim)
             miasto = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_miasto").ToString.Trim)
-            np = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_kodPocztowy").ToString.Trim)
+            kodPocztowy = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_kodPocztowy").ToString.Trim)
             dataWyst = Zapis_EPP.dateconv(rw("dok_DataWystaw"))
             nip = Zapis_EPP.TxtConvert(pll, "WIN", rw("kh_nip").ToString.ToUpper.Trim.Replace("NIP", "").Replace(":", "").Replace("|", "").Replace(" ", ""))
             opis2 = Zapis_EPP.TxtConvert(pll, "WIN", rw("dok_Uwagi").ToString.Trim)
@@ -376,12 +376,12 @@ Partial Public Class Form1
                 dokEU = IIf(rw("kh_UERej"), "1", "0")
             End If
 
-            Select Case idDok
+            Select Case typDok
             '[KP]
-                Case 17
+                Case tw_instynkt.GTTypDok.KP
                     ruchGosp = "KP"
             '[KW]
-                Case 18
+                Case tw_instynkt.GTTypDok.KW
                     ruchGosp = "KW"
             End Select
         Catch ex As Exception
@@ -393,11 +393,11 @@ Partial Public Class Form1
         Try
             sw.WriteLine("[NAGLOWEK]")
             sw.Write(Zapis_EPP.StringsLeftEPP(ruchGosp, 3) & ",1," & wartoscDok.ToString & "," & Zapis_EPP.StringsLeftEPP(numerDokumentu, 30) & "," & dataWyst)
-            sw.Write(",1," & Zapis_EPP.StringsLeftEPP(kod, 20) & "," & Zapis_EPP.StringsLeftEPP(nazwa, 40) & "," & Zapis_EPP.StringsLeftEPP(lp, 80) & "," & Zapis_EPP.StringsLeftEPP(miasto, 30) & "," & Zapis_EPP.StringsLeftEPP(np, 6) & "," & Zapis_EPP.StringsLeftEPP(adres, 50) & "," & Zapis_EPP.StringsLeftEPP(nip, 20) & ",")
+            sw.Write(",1," & Zapis_EPP.StringsLeftEPP(symbolKh, 20) & "," & Zapis_EPP.StringsLeftEPP(nazwa, 40) & "," & Zapis_EPP.StringsLeftEPP(nazwaPelna, 80) & "," & Zapis_EPP.StringsLeftEPP(miasto, 30) & "," & Zapis_EPP.StringsLeftEPP(kodPocztowy, 6) & "," & Zapis_EPP.StringsLeftEPP(adres, 50) & "," & Zapis_EPP.StringsLeftEPP(nip, 20) & ",")
             sw.Write(",,,,,18991230000000,,,,,,,,,,,,,,,," & Zapis_EPP.StringsLeftEPP(szablonId, 30) & "," & Zapis_EPP.StringsLeftEPP(szablonNazwa, 50) & "," & Zapis_EPP.StringsLeftEPP(opis2, 144) & ",1," & dataWyst & ",,,")
             ' The amount is written without its sign, so the direction comes only from KP or KW.
             ' For example, -150.00 is written as 150.00.
-            sw.Write(Zapis_EPP.NFormat(Math.Abs(stawka)) & "," & Zapis_EPP.NFormat(Math.Abs(stawka)) & ",")
+            sw.Write(Zapis_EPP.NFormat(Math.Abs(wartBrutto)) & "," & Zapis_EPP.NFormat(Math.Abs(wartBrutto)) & ",")
             sw.WriteLine("0,,,,""Szef"",""Szef""," & Zapis_EPP.StringsLeftEPP(rodzajKasa, 50) & "," & Zapis_EPP.StringsLeftEPP(rodzajKasaN, 50) & ",,," & Zapis_EPP.StringsLeftEPP(kraj, 50) & "," & Zapis_EPP.StringsLeftEPP(kodKraj, 2) & "," & dokEU)
             sw.WriteLine("")
         Catch ex As Exception
