@@ -14,9 +14,9 @@ Partial Public Class Form1
     ''' </summary>
     Private Function Import_FS(ByVal dokument As XmlNode) As Boolean
         Dim ret As Boolean = True, traktuj As Boolean = True
-        Dim typ As String, dok_Typ As Integer, kh_Id As Integer, Zw As Integer = 0
+        Dim typ As String, dok_Typ As Integer, liczba As Integer, Zw As Integer = 0
         Dim id_Dok As Integer, fskor As String
-        Dim kontrahent, pozycja, k, n, r As XmlNode
+        Dim kontrahent, pozycja, szablon, r As XmlNode
         Dim VatNetto As Decimal = 0, VatBrutto As Decimal = 0, VatKoszt As Decimal = 0
 
         Dim Brutto, Netto, Vat, Koszt As Decimal
@@ -29,16 +29,16 @@ Partial Public Class Form1
         typ = FindDataXmlAttribute(dokument, "RODZAJ").ToString.Trim
         Select Case typ
             Case "FVAT"
-                dok_Typ = 2
+                dok_Typ = tw_instynkt.GTTypDok.FS
                 typ = "FS"
             Case "KFVAT"
-                dok_Typ = 6
+                dok_Typ = tw_instynkt.GTTypDok.KFS
                 typ = "KFS"
             Case "PAR"
-                dok_Typ = 21
+                dok_Typ = tw_instynkt.GTTypDok.PA
                 typ = "PA"
             Case "KPAR"
-                dok_Typ = 14
+                dok_Typ = tw_instynkt.GTTypDok.ZW
                 typ = "ZW"
             ' Any other document kind is skipped without logging and without taking an id.
             Case Else
@@ -62,8 +62,8 @@ Partial Public Class Form1
         'pobieranie numeru dokumentu
         dok_row.Item("dok_numer") = FindDataXmlAttribute(dokument, "NUMER").ToString.Trim
         'pobieranie Id dokumentu
-        If FindDataXmlAttributeType(dokument, "ID", kh_Id) Then
-            dok_row.Item("id") = kh_Id
+        If FindDataXmlAttributeType(dokument, "ID", liczba) Then
+            dok_row.Item("id") = liczba
         Else
             ' Later checks still run after one fails, so every bad date or ID is logged. Only the
             ' sections guarded by traktuj are skipped.
@@ -97,7 +97,7 @@ Partial Public Class Form1
         dok_row.Item("dok_FormaPlatn") = FindDataXml(dokument, "FORMA_PLATNOSCI").ToString.Trim
 
         'pobranie numeru dokumentu korygowanego
-        If traktuj And (dok_Typ = 6 Or dok_Typ = 14) Then
+        If traktuj And (dok_Typ = tw_instynkt.GTTypDok.KFS Or dok_Typ = tw_instynkt.GTTypDok.ZW) Then
             zaliczka = FindDataSubXml(dokument, "KOREKTA")
             If zaliczka IsNot Nothing Then
                 ' DataWystaw is reused here because the issue date has already been copied into
@@ -114,16 +114,16 @@ Partial Public Class Form1
 
         If traktuj Then
             kontrahent = FindDataSubXml(dokument, "KONTRAHENT")
-            k = FindDataSubXml(dokument, "SZABLON")
+            szablon = FindDataSubXml(dokument, "SZABLON")
             VatSaldo = FindDataSubXml(dokument, "VAT_SALDO")
-            If kontrahent IsNot Nothing And k IsNot Nothing And VatSaldo IsNot Nothing Then
+            If kontrahent IsNot Nothing And szablon IsNot Nothing And VatSaldo IsNot Nothing Then
                 dok_row.Item("kh_typ") = 2
                 ' A failed customer lookup also ends in the else branch below, so it is logged as
                 ' a template ID error.
                 traktuj = znajdz_kontrahenta_RewGT(dok_row, kontrahent)
-                If traktuj AndAlso FindDataXmlAttributeType(k, "DOC_ID", kh_Id) Then
-                    dok_row.Item("szablon_id") = kh_Id
-                    dok_row.Item("szablon_nazwa") = FindDataXmlAttribute(k, "NAZWA")
+                If traktuj AndAlso FindDataXmlAttributeType(szablon, "DOC_ID", liczba) Then
+                    dok_row.Item("szablon_id") = liczba
+                    dok_row.Item("szablon_nazwa") = FindDataXmlAttribute(szablon, "NAZWA")
                 Else
                     LogImport("Dokument: " + dok_row.Item("dok_Rodzaj") + " " + dok_row.Item("dok_numer") + " Bład wartość ID Szablon" + vbNewLine)
                     traktuj = False
@@ -158,18 +158,18 @@ Partial Public Class Form1
                         traktuj = False
                         LogImport("Dokument: " + dok_row.Item("dok_Rodzaj") + " " + dok_row.Item("dok_numer") + " Błędna WARTOSC_KOSZT" + vbNewLine)
                     End If
-                    ' kh_Id is reused as a scratch integer, which is safe because the document ID
+                    ' liczba is reused as a scratch integer, which is safe because the document ID
                     ' is already stored in the row.
-                    If FindDataXmlType(pozycja, "SP_UE", kh_Id) Then
-                        Zw = kh_Id
+                    If FindDataXmlType(pozycja, "SP_UE", liczba) Then
+                        Zw = liczba
                     Else
                         traktuj = False
                         LogImport("Dokument: " + dok_row.Item("dok_Rodzaj") + " " + dok_row.Item("dok_numer") + " Błędna wartość SP_UE" + vbNewLine)
                     End If
-                    If FindDataXmlType(pozycja, "OPOD_POZA_PL", kh_Id) Then
+                    If FindDataXmlType(pozycja, "OPOD_POZA_PL", liczba) Then
                         ' Zw is overwritten by each position, so dok_WNT reflects the last
                         ' position. SP_UE=1 together with OPOD_POZA_PL=1 gives 2.
-                        If Zw = 1 And kh_Id = 1 Then Zw = 2
+                        If Zw = 1 And liczba = 1 Then Zw = 2
                     Else
                         traktuj = False
                         LogImport("Dokument: " + dok_row.Item("dok_Rodzaj") + " " + dok_row.Item("dok_numer") + " Błędna wartość OPOD_POZA_PL" + vbNewLine)
@@ -187,7 +187,7 @@ Partial Public Class Form1
                             ZaliczkaTyp = 1
                             ' An invoice with any advance-payment position is retyped from 2 to
                             ' 210. Corrections and receipts keep their type.
-                            If dok_row.Item("dok_typ") = 2 Then
+                            If dok_row.Item("dok_typ") = tw_instynkt.GTTypDok.FS Then
                                 dok_row.Item("dok_typ") = 210
                             End If
                         End If

@@ -23,11 +23,10 @@ Partial Public Class Form1
         Dim bolImportOK_DOK As Boolean = True 'informacja o powodzeniu importu pojedyńczego  
         Dim strDok_Rodzaj As String 'rodzaj dokumentu "FZ" dla dok_Typ=1
         Dim lngID As Integer 'identyfikator dokumentu
-        Dim lngID_KontrahentaERP As Integer
+        Dim lngID_Szablonu As Integer
         Dim lngdok_Typ As Integer
         Dim datData As Date
         Dim decNetto As Decimal
-        Dim decVat As Decimal
         Dim decBrutto As Decimal
         Dim zmXmlNodeKontrahent As XmlNode 'XML wezel Kontrahenta
         Dim zmXmlNodeSzablon As XmlNode 'XML wezel Szablony
@@ -62,10 +61,10 @@ Partial Public Class Form1
         ' advanced for it.
         Select Case strDok_Rodzaj
             Case "ZAK"
-                lngdok_Typ = 1
+                lngdok_Typ = tw_instynkt.GTTypDok.FZ
                 strDok_Rodzaj = "FZ"
             Case "KZA"
-                lngdok_Typ = 5
+                lngdok_Typ = tw_instynkt.GTTypDok.KFZ
                 strDok_Rodzaj = "KFZ"
             Case Else
                 Return False
@@ -124,7 +123,7 @@ Partial Public Class Form1
 
         ' KOREKTA is read only for KZA documents. If the section is missing, the correction date
         ' and number stay unset and the document is not rejected.
-        If bolImportOK_DOK And lngdok_Typ = 5 Then
+        If bolImportOK_DOK And lngdok_Typ = tw_instynkt.GTTypDok.KFZ Then
             'dla korekt dodaj dane
             zmXmlNodeKorekta = FindDataSubXml(dokument, "KOREKTA")
             If zmXmlNodeKorekta IsNot Nothing Then
@@ -167,8 +166,8 @@ Partial Public Class Form1
                 ' template and VAT steps.
                 bolImportOK_DOK = znajdz_kontrahenta_RewGT(dokRewGT, zmXmlNodeKontrahent)
                 If bolImportOK_DOK Then
-                    If FindDataXmlAttributeType(zmXmlNodeSzablon, "DOC_ID", lngID_KontrahentaERP) Then
-                        dokRewGT("szablon_id") = lngID_KontrahentaERP
+                    If FindDataXmlAttributeType(zmXmlNodeSzablon, "DOC_ID", lngID_Szablonu) Then
+                        dokRewGT("szablon_id") = lngID_Szablonu
                         dokRewGT("szablon_nazwa") = FindDataXmlAttribute(zmXmlNodeSzablon, "NAZWA")
                     Else
                         LogImport("Dokument: " & dokRewGT("dok_Rodzaj") & " " & dokRewGT("dok_numer") & " Bład wartość ID Szablon" & vbNewLine)
@@ -181,9 +180,9 @@ Partial Public Class Form1
             End If
 
             'sprawdz czy dokument to RZ
-            If bolImportOK_DOK And zmXmlNodeVat Is Nothing And lngdok_Typ = 1 And sWnt = 0 Then
+            If bolImportOK_DOK And zmXmlNodeVat Is Nothing And lngdok_Typ = tw_instynkt.GTTypDok.FZ And sWnt = 0 Then
                 'można ale bez vata (np. wpis z biletu)
-                lngdok_Typ = 3
+                lngdok_Typ = tw_instynkt.GTTypDok.RZ
                 strDok_Rodzaj = "RZ"
                 dokRewGT("dok_Typ") = lngdok_Typ
                 dokRewGT("dok_Rodzaj") = strDok_Rodzaj

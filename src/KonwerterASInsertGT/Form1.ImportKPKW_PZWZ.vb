@@ -9,7 +9,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Function Import_KPKW(ByVal dokument As System.Xml.XmlNode) As Boolean
-        Dim NewRowDok As System.Data.DataRow, tmp As String, tmpId As Integer, ValueArtNetto As Decimal
+        Dim NewRowDok As System.Data.DataRow, kodPozycji As String, tmpId As Integer, ValueArtNetto As Decimal
         Dim dok_id As Integer, dok_rodzaj As String, dok_Numer As String, dok_NumerPozycji As String
         Dim XmlNode_Poz As System.Xml.XmlNode, XmlNode_Kontr As System.Xml.XmlNode, XmlNode_Szablon As System.Xml.XmlNode
         Dim dataczas As System.DateTime, dok_typ As Integer
@@ -35,13 +35,13 @@ Partial Public Class Form1
         For Each XmlNode_Poz In dokument.ChildNodes 'przetworzenie wszystkich pozycji dokumentów 
             If XmlNode_Poz.Name = "POZYCJA" Then
                 PrawidloweDane = IdPrawidlowe ' each position is checked on its own
-                tmp = FindDataXmlAttribute(XmlNode_Poz, "KOD").ToString.Trim 'kod pozycji
+                kodPozycji = FindDataXmlAttribute(XmlNode_Poz, "KOD").ToString.Trim 'kod pozycji
                 dok_NumerPozycji = FindDataXmlAttribute(XmlNode_Poz, "NUMER").ToString.Trim 'numer pozycji, na wypadek błędnych danych
                 ' Each POZYCJA becomes a separate row: KASA_P as KP (type 17), KASA_M as KW (type
                 ' 18).
-                Select Case tmp
-                    Case "KASA_P" : dok_typ = 17 : dok_rodzaj = "KP"
-                    Case "KASA_M" : dok_typ = 18 : dok_rodzaj = "KW"
+                Select Case kodPozycji
+                    Case "KASA_P" : dok_typ = tw_instynkt.GTTypDok.KP : dok_rodzaj = "KP"
+                    Case "KASA_M" : dok_typ = tw_instynkt.GTTypDok.KW : dok_rodzaj = "KW"
                     Case Else
                         LogImport("Dokument: " & dok_Numer & " - " & dok_NumerPozycji & " Nieznany Kod dokumentu. Import przerwany" & vbCrLf)
                         ' An unknown KOD ends the whole document. Rows added for earlier positions
@@ -122,10 +122,10 @@ Partial Public Class Form1
         Dim SprzedazZakup As Integer = 0
         Select Case dok_rodzaj
             Case "PZ"
-                dok_typ = 10 'przyjęcie zewnętrzne
+                dok_typ = tw_instynkt.GTTypDok.PZ 'przyjęcie zewnętrzne
                 SprzedazZakup = 1
             Case "WZ"
-                dok_typ = 11 'wydanie zewnętrzne
+                dok_typ = tw_instynkt.GTTypDok.WZ 'wydanie zewnętrzne
                 SprzedazZakup = 2
             Case Else : Return True
         End Select
@@ -212,11 +212,10 @@ Partial Public Class Form1
     End Function
 
     ''' <summary>
-    ''' Always returns the string "True", which the callers turn back into Boolean True. A partner
-    ''' not found in the database falls back to a built symbol instead of failing. Reads kh_Typ from
-    ''' the row, so the caller must set it first.
+    ''' Always returns True. A partner not found in the database falls back to a built symbol
+    ''' instead of failing. Reads kh_Typ from the row, so the caller must set it first.
     ''' </summary>
-    Private Function znajdz_kontrahenta_RewGT(ByRef Dokument As System.Data.DataRow, ByVal Firma As System.Xml.XmlNode) As String
+    Private Function znajdz_kontrahenta_RewGT(ByRef Dokument As System.Data.DataRow, ByVal Firma As System.Xml.XmlNode) As Boolean
         Dim firmyMini As New DataTable
         Dim kluczKh As String
         Dim KhTyp As Integer, KHTypNowyTmp As Integer
@@ -289,7 +288,7 @@ Partial Public Class Form1
                 End If
                 ' A matched partner keeps its own type only when it equals the document's type or
                 ' is 0. Any other positive type becomes 0, meaning both sales and purchase.
-                If (KHTypNowyTmp > 0) AndAlso (KHTypNowyTmp <> KhTyp) Then KHTypNowyTmp = CInt(0)
+                If (KHTypNowyTmp > 0) AndAlso (KHTypNowyTmp <> KhTyp) Then KHTypNowyTmp = 0
             Else
                 ' With no match, or a failed query, a symbol is built from the bare NIP and the
                 ' XML ID, e.g. NIP "123-456-78-90" and ID "55" give "1234567890 ID:55".
@@ -300,14 +299,14 @@ Partial Public Class Form1
         If String.IsNullOrEmpty(PanstwoKod) AndAlso Panstwo.ToUpper = "POLSKA" Then PanstwoKod = "PL"
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
         ' te dane ładujemy bezpośrednio do dokumentu
-        Dokument("kh_symbol") = CStr(kh_Symbol)
-        Dokument("kh_nazwa") = CStr(kh_NazwaPelna)
-        Dokument("kh_adres") = CStr(kh_adres)
-        Dokument("kh_miasto") = CStr(kh_miasto)
-        Dokument("kh_kodPocztowy") = CStr(kh_kodPocztowy)
-        Dokument("kh_nip") = CStr(kh_NIP)
-        Dokument("kh_Panstwo") = CStr(Panstwo)
-        Dokument("kh_PanstwoKod") = CStr(PanstwoKod)
+        Dokument("kh_symbol") = kh_Symbol
+        Dokument("kh_nazwa") = kh_NazwaPelna
+        Dokument("kh_adres") = kh_adres
+        Dokument("kh_miasto") = kh_miasto
+        Dokument("kh_kodPocztowy") = kh_kodPocztowy
+        Dokument("kh_nip") = kh_NIP
+        Dokument("kh_Panstwo") = Panstwo
+        Dokument("kh_PanstwoKod") = PanstwoKod
         Dokument("kh_UERej") = CzyUEvat
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
         If kh_Symbol <> konf.VStr1 Then
@@ -321,7 +320,7 @@ Partial Public Class Form1
                     CzyJestFirma = True 'jest firma
                     If myRow("kh_Typ") <> KhTyp Then ' jest firma
                         myRow("kh_Typ") = 0 'sprzedaż i zakup
-                        Dokument("kh_Typ") = CInt(0)  'sprzedaż i zakup
+                        Dokument("kh_Typ") = 0  'sprzedaż i zakup
                     End If
                     Exit For 'wyszły dane
                 End If
@@ -348,7 +347,7 @@ Partial Public Class Form1
             End If
         End If
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~       
-        Return CStr(True)
+        Return True
     End Function
 
     ''' <summary>
@@ -357,8 +356,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function DodajKHDetal() As Boolean
         Dim wynik As Boolean = True 'domyślnie że będzie dobry
-        Dim t1 As String
-        Dim zapz As New System.Data.DataTable
+        Dim kontrahent As New System.Data.DataTable
         Dim sql As String = "SELECT kh_id, kh_symbol, adr__Ewid.* FROM dbo.kh__kontrahent" +
                              " LEFT JOIN dbo.adr__Ewid ON (adr_TypAdresu=1 AND adr_IdObiektu=kh_Id) WHERE kh_symbol="
         Dim wydzial As String
@@ -367,19 +365,18 @@ Partial Public Class Form1
 
         Dim myRow As DataRow
 
-        t1 = sql + str2sqlQuot(wydzial, False)
-        If sql_Select(Myconn.SqlConn, True, zapz, t1, "Bład wyszukania kontrahenta w Rewizorze GT po NIPie", Nothing, 1500) AndAlso zapz.Rows.Count > 0 Then
+        If sql_Select(Myconn.SqlConn, True, kontrahent, sql + str2sqlQuot(wydzial, False), "Bład wyszukania kontrahenta w Rewizorze GT po NIPie", Nothing, 1500) AndAlso kontrahent.Rows.Count > 0 Then
             '###################################################################
             ' dla Wydziału
             myRow = Firmy.NewRow
-            myRow("kh_typ") = CInt(0)  'sprzedaż i zakup
-            myRow("kh_symbol") = zapz.Rows(0).Item("kh_Symbol")
-            myRow("kh_nazwa") = zapz.Rows(0).Item("adr_Nazwa")
-            myRow("kh_nazwaPelna") = zapz.Rows(0).Item("adr_NazwaPelna")
-            myRow("kh_adres") = zapz.Rows(0).Item("adr_Adres")
-            myRow("kh_miasto") = zapz.Rows(0).Item("adr_Miejscowosc")
-            myRow("kh_kodPocztowy") = zapz.Rows(0).Item("adr_Kod")
-            myRow("kh_nip") = zapz.Rows(0).Item("adr_NIP")
+            myRow("kh_typ") = 0  'sprzedaż i zakup
+            myRow("kh_symbol") = kontrahent.Rows(0).Item("kh_Symbol")
+            myRow("kh_nazwa") = kontrahent.Rows(0).Item("adr_Nazwa")
+            myRow("kh_nazwaPelna") = kontrahent.Rows(0).Item("adr_NazwaPelna")
+            myRow("kh_adres") = kontrahent.Rows(0).Item("adr_Adres")
+            myRow("kh_miasto") = kontrahent.Rows(0).Item("adr_Miejscowosc")
+            myRow("kh_kodPocztowy") = kontrahent.Rows(0).Item("adr_Kod")
+            myRow("kh_nip") = kontrahent.Rows(0).Item("adr_NIP")
             Firmy.Rows.Add(myRow)
             '###################################################################
         Else
@@ -392,8 +389,6 @@ Partial Public Class Form1
         Dim Wynik As Boolean = True
         Dim zapz As String
         '--------------------------------------------------------------------------------------------
-
-        Dim DTOfert As New System.Data.DataTable
 
         zapz = "SELECT vat_id, vat_stawka, vat_symbol, vat_nazwa FROM dbo.sl_StawkaVAT WHERE vat_CzyWidoczna=1 ORDER BY vat_stawka DESC"
         Wynik = Wspolne_RALSAZA.sql_Select(Myconn.SqlConn, Wynik, DTStawkiVAT, zapz, "Błąd odczytu danych stawek VAT", Nothing, 1500)

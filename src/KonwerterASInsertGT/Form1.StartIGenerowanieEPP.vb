@@ -402,7 +402,7 @@ Partial Public Class Form1
      dok_typ = w1.Item("dok_Typ")
      ' Only these types go through epp_obrotowe. All of them are written before any cash document
      ' (17, 18) in the second pass.
-     If dok_typ = 1 Or dok_typ = 2 Or dok_typ = 3 Or dok_typ = 5 Or dok_typ = 6 Or dok_typ = 210 Or dok_typ = 21 Or dok_typ = 14 Or dok_typ = 10 Or dok_typ = 11 Then
+     If dok_typ = tw_instynkt.GTTypDok.FZ Or dok_typ = tw_instynkt.GTTypDok.FS Or dok_typ = tw_instynkt.GTTypDok.RZ Or dok_typ = tw_instynkt.GTTypDok.KFZ Or dok_typ = tw_instynkt.GTTypDok.KFS Or dok_typ = 210 Or dok_typ = tw_instynkt.GTTypDok.PA Or dok_typ = tw_instynkt.GTTypDok.ZW Or dok_typ = tw_instynkt.GTTypDok.PZ Or dok_typ = tw_instynkt.GTTypDok.WZ Then
       If epp_obrotowe(pl, w1, Firmy) = False Then
        sval = False
        Exit For
@@ -421,7 +421,7 @@ Partial Public Class Form1
 
     If w1.Item("zaznacz") Then
      dok_typ = w1.Item("dok_Typ")
-     If dok_typ = 17 Or dok_typ = 18 Then
+     If dok_typ = tw_instynkt.GTTypDok.KP Or dok_typ = tw_instynkt.GTTypDok.KW Then
       If epp_kasa(pl, w1, Firmy) = False Then
        sval = False
        Exit For
@@ -547,28 +547,28 @@ Partial Public Class Form1
  End Function
 
  Private Sub bt_przegladaj_EPP_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles bt_przegladaj_EPP.Click
-  Dim loadFileDialog As New SaveFileDialog
+  Dim dlg As New SaveFileDialog
   Try
    If tx_insert_eksport_file.Text.Trim().Length > 0 Then
     ' Start in the current file's folder, else the last remembered one. A bad path is ignored and
     ' leaves the dialog default.
-    loadFileDialog.InitialDirectory = Path.GetDirectoryName(tx_insert_eksport_file.Text.Trim())
+    dlg.InitialDirectory = Path.GetDirectoryName(tx_insert_eksport_file.Text.Trim())
    Else
-    loadFileDialog.InitialDirectory = RegPath.ReadRegConfigKey("EppPath", "")
+    dlg.InitialDirectory = RegPath.ReadRegConfigKey("EppPath", "")
    End If
   Catch ex As Exception
   End Try
 
-  loadFileDialog.Filter = "Pliki danych (*.epp)|*.epp"
-  loadFileDialog.FilterIndex = 1
-  loadFileDialog.RestoreDirectory = True
-  loadFileDialog.Title = "Wybierz plik do eksportu danych Insert GT EPP"
-  If loadFileDialog.ShowDialog() = DialogResult.OK Then
-   tx_insert_eksport_file.Text = loadFileDialog.FileName
+  dlg.Filter = "Pliki danych (*.epp)|*.epp"
+  dlg.FilterIndex = 1
+  dlg.RestoreDirectory = True
+  dlg.Title = "Wybierz plik do eksportu danych Insert GT EPP"
+  If dlg.ShowDialog() = DialogResult.OK Then
+   tx_insert_eksport_file.Text = dlg.FileName
    ' The chosen folder is remembered for the next browse.
-   RegPath.WriteRegConfigKey("EppPath", Path.GetDirectoryName(loadFileDialog.FileName))
+   RegPath.WriteRegConfigKey("EppPath", Path.GetDirectoryName(dlg.FileName))
   End If
-  loadFileDialog.Dispose()
+  dlg.Dispose()
  End Sub
 
 End Class
