@@ -12,7 +12,7 @@ Public Class Zapis_EPP
     ''' </summary>
     Public Shared Function zapisz_towary_epp(ByVal SW As StreamWriter, ByVal towary_wybrane As DataTable, ByVal myconn As SqlConnection, ByVal pg_start As Byte, ByVal pg1 As Object) As Boolean
 
-        Dim stop_gt As Boolean = True
+        Dim wynik As Boolean = True
 
         Dim sd_tw As New DataTable
         Dim sd_kh As New DataTable
@@ -25,7 +25,7 @@ Public Class Zapis_EPP
         Dim rz_kh As DataRow
         Dim rz_cechy As DataRow()
 
-        Dim towrz As Byte
+        Dim rodzaj_tw As Byte
         Dim tctw As Byte
 
         Dim pytanie As String
@@ -42,12 +42,12 @@ Public Class Zapis_EPP
             "LEFT JOIN dbo.tw_Cena tc ON tw_id=tc.tc_IdTowar " &
             "LEFT JOIN dbo.sl_GrupaTw G ON tw_IdGrupa=grt_Id " &
         "ORDER BY tw_symbol"
-        stop_gt = sql_Select(myconn, stop_gt, sd_tw, pytanie, "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
-        stop_gt = sql_Select(myconn, stop_gt, sd_kh, "SELECT kh_id, kh_symbol from kh__kontrahent", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
-        stop_gt = sql_Select(myconn, stop_gt, sd_twp, "SELECT * from dbo.tw_Parametr", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
+        wynik = sql_Select(myconn, wynik, sd_tw, pytanie, "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
+        wynik = sql_Select(myconn, wynik, sd_kh, "SELECT kh_id, kh_symbol from kh__kontrahent", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
+        wynik = sql_Select(myconn, wynik, sd_twp, "SELECT * from dbo.tw_Parametr", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
         ' The INNER JOIN after the LEFT JOIN drops products that have no features. For those
         ' products the Select in the features loop simply returns no rows.
-        stop_gt = sql_Select(myconn, stop_gt, sd_cht, "SELECT tw_id, tw_symbol, ctw_Nazwa " &
+        wynik = sql_Select(myconn, wynik, sd_cht, "SELECT tw_id, tw_symbol, ctw_Nazwa " &
                                                     "FROM dbo.tw__towar " &
                                                     "LEFT JOIN dbo.tw_CechaTw ON tw_id=cht_IdTowar " &
                                                     "INNER JOIN sl_cechaTw ON cht_IdCecha=ctw_Id " &
@@ -55,7 +55,7 @@ Public Class Zapis_EPP
 
         ' All four reads must succeed. Any single failure returns False before anything is written
         ' to SW.
-        If stop_gt = False Then
+        If wynik = False Then
             sd_tw.Dispose()
             sd_kh.Dispose()
             sd_twp.Dispose()
@@ -77,21 +77,21 @@ Public Class Zapis_EPP
 
 
         Dim licz_rzedow As Integer = 0
-        Dim licz_tak_nie As Integer = towary_wybrane.Rows.Count
+        Dim liczba_wybranych As Integer = towary_wybrane.Rows.Count
         For Each rzad In towary_wybrane.Rows
             licz_rzedow = licz_rzedow + 1
             ' Progress is split across the sections: products take pg_start+0..20, prices +20..30,
             ' groups +30..35 and features +35..40. For example, row 25 of 50 gives Int(25/50*20) =
             ' 10. With no selected rows the loops never run, so the zero count is never used as a
             ' divisor. pg1 is late-bound and only needs a Value property.
-            pg1.Value = pg_start + Int(licz_rzedow / licz_tak_nie * 20)
+            pg1.Value = pg_start + Int(licz_rzedow / liczba_wybranych * 20)
             rz_tw = sd_tw.Rows.Find(rzad("tw_id"))
             If rz_tw Is Nothing Then
                 blad("Błąd dla towaru o id tw=" & rzad("tw_id"), Nothing, Nothing, Nothing)
                 Return False
             End If
 
-            towrz = CType(rz_tw("tw_rodzaj"), Byte)
+            rodzaj_tw = CType(rz_tw("tw_rodzaj"), Byte)
 
             Dim tw_symbol As String = lewo(rz_tw("tw_symbol"), 20)
             Dim tw_DostSymbol As String = lewo(rz_tw("tw_DostSymbol"), 20)
@@ -143,7 +143,7 @@ Public Class Zapis_EPP
             Dim tw_JednMiary1 As String = lewo(rz_tw("tw_JednMiary"), 10)
             Dim tw_Objetosc As Double = wart(rz_tw("tw_Objetosc"))
             Dim tw_Wysokosc As Double = 0
-            Dim tw_TwrdLimpopy As String = CStr(0)
+            Dim tw_TwrdLimpopy As String = "0"
             Dim tw_CenaOtwarta As Byte = wart(rz_tw("tw_CenaOtwarta"))
             Dim tw_Uwagi As String = lewo(rz_tw("tw_Uwagi"), 255)
             Dim tc_PodstawaKC As Byte = wart(rz_tw("tc_PodstawaKC"))
@@ -157,7 +157,7 @@ Public Class Zapis_EPP
             Dim tw_Pole6 As String = lewo(rz_tw("tw_Pole6"), 50)
             Dim tw_Pole7 As String = lewo(rz_tw("tw_Pole7"), 50)
             Dim tw_Pole8 As String = lewo(rz_tw("tw_Pole8"), 50)
-            SW.Write(towrz.ToString & "," & ch34(tw_symbol) & "," & ch34(tw_DostSymbol) & "," & ch34(tw_PodstKodKresk) & "," & ch34(tw_Nazwa) & "," & ch34(tw_Opis) & "," & ch34(tw_UrzNazwa) & "," & ch34(tw_SWW) & "," & ch34(tw_PKWiU) & "," & ch34(tw_JednMiary) & ",")
+            SW.Write(rodzaj_tw.ToString & "," & ch34(tw_symbol) & "," & ch34(tw_DostSymbol) & "," & ch34(tw_PodstKodKresk) & "," & ch34(tw_Nazwa) & "," & ch34(tw_Opis) & "," & ch34(tw_UrzNazwa) & "," & ch34(tw_SWW) & "," & ch34(tw_PKWiU) & "," & ch34(tw_JednMiary) & ",")
             SW.Write(ch34(vat_SymbolSp) & "," & NFormat(vat_StawkaSp) & "," & ch34(vat_SymbolZk) & "," & NFormat(vat_StawkaZk) & "," & NFormat(tw_ost_cenazak) & "," & NFormat(tc_CenaNettoSp) & "," & ch34(tw_JednMiaryZak) & "," & NFormat(tc_WalutaKurs) & "," & ch34(tc_WalutaId) & ",")
             SW.Write(ch34(tw_IdOpakowanie_tw_symbol) & "," & ch34(tw_JednStanMin) & "," & NFormat(tw_StanMin) & "," & NFormat(tw_CzasDostawy) & "," & ch34(tw_IdPodstDostawca) & "," & dateconv(tw_DniWaznosc_data) & "," & NFormat(tw_DniWaznosc) & "," & ch34(tw_JednMiary1) & "," & NFormat(tw_Objetosc) & ",")
             SW.Write(NFormat(tw_Wysokosc) & "," & ch34(tw_TwrdLimpopy) & "," & tw_CenaOtwarta.ToString & "," & ch34(tw_Uwagi) & "," & tc_PodstawaKC.ToString & "," & tw_WagaEtykiet.ToString & "," & ch34(tw_Pole1) & "," & ch34(tw_Pole2) & "," & ch34(tw_Pole3) & "," & ch34(tw_Pole4) & ",")
@@ -172,7 +172,7 @@ Public Class Zapis_EPP
         licz_rzedow = 0
         For Each rzad In towary_wybrane.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + 20 + Int(licz_rzedow / licz_tak_nie * 10)
+            pg1.Value = pg_start + 20 + Int(licz_rzedow / liczba_wybranych * 10)
             ' There is no Nothing check here, because the first loop already returned False for
             ' any id that is missing from sd_tw.
             rz_tw = sd_tw.Rows.Find(rzad("tw_id"))
@@ -202,7 +202,7 @@ Public Class Zapis_EPP
         licz_rzedow = 0
         For Each rzad In towary_wybrane.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + 30 + Int(licz_rzedow / licz_tak_nie * 5)
+            pg1.Value = pg_start + 30 + Int(licz_rzedow / liczba_wybranych * 5)
             rz_tw = sd_tw.Rows.Find(rzad("tw_id"))
             If rz_tw Is Nothing = False AndAlso Not IsDBNull(rz_tw("grt_Nazwa")) Then
                 ' The group name is quoted like every text field, followed by a trailing comma.
@@ -218,7 +218,7 @@ Public Class Zapis_EPP
         licz_rzedow = 0
         For Each rzad In towary_wybrane.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + 35 + Int(licz_rzedow / licz_tak_nie * 5)
+            pg1.Value = pg_start + 35 + Int(licz_rzedow / liczba_wybranych * 5)
             ' The filter is built from the numeric id as text, and the rows come back in tw_symbol
             ' order.
             rz_cechy = sd_cht.Select("tw_id =" & rzad("tw_id").ToString)
@@ -238,7 +238,7 @@ Public Class Zapis_EPP
         sd_twp.Dispose()
         sd_cht.Dispose()
 
-        Return stop_gt
+        Return wynik
 
     End Function
 
@@ -250,7 +250,7 @@ Public Class Zapis_EPP
     Public Shared Function zapisz_naglowek_epp(ByVal SW As StreamWriter, ByVal rwp As DataRow, ByVal rwm As DataRow, ByVal DtOd As Date, ByVal DtDo As Date,
                                                ByVal program_tworzacy As String,
                                                Optional ByVal WersjaEPP As String = "1.05", Optional StronaKodowa As String = "1250") As Boolean
-        Dim stop_gt As Boolean = True
+        Dim wynik As Boolean = True
 
         Dim pd_Nazwa As String
         Dim pd_NazwaPelna As String
@@ -266,8 +266,6 @@ Public Class Zapis_EPP
         Dim mag_nazwa As String
         Dim mag_opis As String
         Dim mag_Analityka As String
-        Dim DtOd1 As Date
-        Dim DtDo1 As Date
         Dim DaneOd As String
         Dim DataWygenerowania As Date
         Dim DaneNa As String
@@ -290,9 +288,6 @@ Public Class Zapis_EPP
         mag_opis = lewo(rwm("mag_opis"), 255)
         mag_Analityka = lewo(rwm("mag_Analityka"), 5)
 
-        DtOd1 = DtOd
-        DtDo1 = DtDo
-
         ' Left, unlike lewo, returns "" for Nothing instead of depending on the value's type.
         DaneOd = Left(program_tworzacy, 35)
         DataWygenerowania = Date.Today
@@ -309,15 +304,15 @@ Public Class Zapis_EPP
             SW.Write(ch34(WersjaEPP) & "," & TypPakietu & "," & StronaKodowa & "," & ch34(Program) & "," & ch34(RodzajEksportu) & ",")
             SW.Write(ch34(pd_Nazwa) & "," & ch34(pd_NazwaPelna) & "," & ch34(pd_Miejscowosc) & "," & ch34(pd_Kod) & "," & ch34(pd_Adres) & "," & ch34(pd_nip) & "," & ch34(mag_symbol) & ",")
             ' The literal 1 between the warehouse analytics and the dates is a fixed field value.
-            SW.Write(ch34(mag_nazwa) & "," & ch34(mag_opis) & "," & ch34(mag_Analityka) & ",1," & dateconv(DtOd1) & "," & dateconv(DtDo1) & "," & ch34(DaneOd) & "," & dateconv(DataWygenerowania) & "," & ch34(DaneNa))
+            SW.Write(ch34(mag_nazwa) & "," & ch34(mag_opis) & "," & ch34(mag_Analityka) & ",1," & dateconv(DtOd) & "," & dateconv(DtDo) & "," & ch34(DaneOd) & "," & dateconv(DataWygenerowania) & "," & ch34(DaneNa))
             SW.WriteLine("," & ch34(DataWAktualizacja) & "," & ch34(NIP_UE) & "," & Nip_ue_wypelniony.ToString)
             SW.WriteLine("")
         Catch ex As Exception
             blad("Bład zapisu pliku epp - nagłówka", ex, Nothing, Nothing)
-            stop_gt = False
+            wynik = False
         End Try
 
-        Return stop_gt
+        Return wynik
 
     End Function
 
@@ -344,7 +339,7 @@ Public Class Zapis_EPP
         If Not st Is Nothing Then
             If st.GetType.ToString = "System.String" Then
                 If st.Trim.Length > 0 Then
-                    zwrot = Chr(34) & st.Replace(Chr(34), Chr(34) + Chr(34)).ToString.Replace(Chr(13) & Chr(10), Chr(13) & Chr(13) & Chr(10)) & Chr(34)
+                    zwrot = Chr(34) & st.Replace(Chr(34), Chr(34) + Chr(34)).Replace(Chr(13) & Chr(10), Chr(13) & Chr(13) & Chr(10)) & Chr(34)
                 End If
             End If
         End If
@@ -352,13 +347,11 @@ Public Class Zapis_EPP
     End Function
 
     Public Shared Function dateconv(ByVal dt As Object) As String
-        Dim zwrot As String = dt2str(dt, Daty2StrEnum.Dt2StrEPP)
-        Return zwrot
+        Return dt2str(dt, Daty2StrEnum.Dt2StrEPP)
     End Function
 
     Public Shared Function dateconv2(ByVal dt As Object) As String
-        Dim zwrot As String = dt2str(dt, Daty2StrEnum.Dt2StrPolska)
-        Return zwrot
+        Return dt2str(dt, Daty2StrEnum.Dt2StrPolska)
     End Function
 
     ''' <summary>
@@ -438,7 +431,7 @@ Public Class Zapis_EPP
     ''' kh_id rows. Rows with a NULL kh_id are skipped in the first and last sections.
     ''' </summary>
     Public Shared Function zapisz_kontrahenci_epp(ByVal SW As StreamWriter, ByVal kontrahenci_wybrani As DataTable, ByVal myconn As SqlConnection, ByVal pg_start As Byte, ByVal pg1 As Object) As Boolean
-        Dim stop_gt As Boolean = True
+        Dim wynik As Boolean = True
 
         Dim sd_kh As New DataTable
         Dim sd_ckh As New DataTable
@@ -447,7 +440,7 @@ Public Class Zapis_EPP
         Dim rz_kh As DataRow
         Dim rz_cechy As DataRow()
         Dim pytanie As String
-        Dim twartr As Byte
+        Dim nr_cechy As Byte
 
         ' SET LANGUAGE is sent in the same batch, so it is already in force when the SELECT runs.
         pytanie = "SET LANGUAGE ENGLISH " & vbCrLf &
@@ -457,16 +450,16 @@ Public Class Zapis_EPP
             "LEFT JOIN dbo.sl_Panstwo P ON P.pa_Id=A.adr_IdPanstwo "
         pytanie &= "LEFT JOIN dbo.sl_GrupaKh ON kh_idGrupa=grk_Id " &
             "LEFT JOIN dbo.rb__RachBankowy R ON (K.kh_id=R.rb_IdObiektu AND R.rb_TypObiektu=1 and R.rb_Podstawowy=1 and R.rb_Status='N')"
-        stop_gt = sql_Select(myconn, stop_gt, sd_kh, pytanie, "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
+        wynik = sql_Select(myconn, wynik, sd_kh, pytanie, "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
 
         ' The INNER JOIN after the LEFT JOIN keeps only customers that have at least one feature.
-        stop_gt = sql_Select(myconn, stop_gt, sd_ckh, "SELECT kh_id, kh_symbol, ckh_Nazwa " &
+        wynik = sql_Select(myconn, wynik, sd_ckh, "SELECT kh_id, kh_symbol, ckh_Nazwa " &
                                                     "FROM dbo.kh__Kontrahent " &
                                                     "LEFT JOIN dbo.kh_CechaKh ON kh_id=ck_IdKhnt " &
                                                     "INNER JOIN dbo.sl_cechaKh ON ck_IdCecha=ckh_Id " &
                                                     "ORDER BY kh_symbol", "Błąd odczytu danych z bazy SQL.", Nothing, 1500)
 
-        If stop_gt = False Then
+        If wynik = False Then
             sd_kh.Dispose()
             sd_ckh.Dispose()
             Return False
@@ -479,10 +472,10 @@ Public Class Zapis_EPP
         SW.WriteLine("")
         SW.WriteLine("[ZAWARTOSC]")
         Dim licz_rzedow As Integer = 0
-        Dim licz_tak_nie As Integer = kontrahenci_wybrani.Rows.Count
+        Dim liczba_wybranych As Integer = kontrahenci_wybrani.Rows.Count
         For Each rzad In kontrahenci_wybrani.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + Int(licz_rzedow / licz_tak_nie * 20)
+            pg1.Value = pg_start + Int(licz_rzedow / liczba_wybranych * 20)
             ' An id that is missing from sd_kh aborts the export, leaving the sections already
             ' written in SW.
             If IsDBNull(rzad("kh_id")) = False Then
@@ -520,7 +513,7 @@ Public Class Zapis_EPP
                 Dim kh_Pole6 As String = lewo(rz_kh("kh_Pole6"), 50)
                 Dim kh_Pole7 As String = lewo(rz_kh("kh_Pole7"), 50)
                 Dim kh_Pole8 As String = lewo(rz_kh("kh_Pole8"), 50)
-                Dim dr_Bank As String = lewo(rz_kh("rb_Bank"), 50)
+                Dim rb_Bank As String = lewo(rz_kh("rb_Bank"), 50)
                 Dim rb_Numer As String = lewo(rz_kh("rb_Numer"), 50)
                 Dim pa_Nazwa As String = lewo(rz_kh("pa_Nazwa"), 50)
                 Dim pa_KodPanstwaUE As String
@@ -540,7 +533,7 @@ Public Class Zapis_EPP
                 If rz_kh("kh_jednorazowy") = 0 Then
                     SW.Write(kh_Rodzaj.ToString & "," & ch34(kh_Symbol) & "," & ch34(adr_Nazwa) & "," & ch34(adr_NazwaPelna) & "," & ch34(adr_Miejscowosc) & "," & ch34(adr_Kod) & "," & ch34(adr_Adres) & "," & ch34(adr_NIP) & "," & ch34(kh_REGON) & ",")
                     SW.Write(ch34(adr_Telefon) & "," & ch34(adr_Faks) & "," & ch34(adr_Www) & "," & ch34(kh_EMail) & "," & ch34(kh_WWW) & "," & ch34(kh_Pracownik) & "," & ch34(kh_NrAnalitykaO) & "," & ch34(kh_NrAnalitykaD) & "," & ch34(kh_Pole1) & ",")
-                    SW.Write(ch34(kh_Pole2) & "," & ch34(kh_Pole3) & "," & ch34(kh_Pole4) & "," & ch34(kh_Pole5) & "," & ch34(kh_Pole6) & "," & ch34(kh_Pole7) & "," & ch34(kh_Pole8) & "," & ch34(dr_Bank) & "," & ch34(rb_Numer) & ",")
+                    SW.Write(ch34(kh_Pole2) & "," & ch34(kh_Pole3) & "," & ch34(kh_Pole4) & "," & ch34(kh_Pole5) & "," & ch34(kh_Pole6) & "," & ch34(kh_Pole7) & "," & ch34(kh_Pole8) & "," & ch34(rb_Bank) & "," & ch34(rb_Numer) & ",")
                     SW.WriteLine(ch34(pa_Nazwa) & "," & ch34(pa_KodPanstwaUE) & "," & kh_PodVATZarejestrowanyWUE_bit.ToString)
                 End If
             End If
@@ -554,7 +547,7 @@ Public Class Zapis_EPP
         licz_rzedow = 0
         For Each rzad In kontrahenci_wybrani.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + 20 + Int(licz_rzedow / licz_tak_nie * 10)
+            pg1.Value = pg_start + 20 + Int(licz_rzedow / liczba_wybranych * 10)
             rz_kh = sd_kh.Rows.Find(rzad("kh_id"))
             If rz_kh Is Nothing = False AndAlso Not IsDBNull(rz_kh("grk_Nazwa")) Then
                 SW.WriteLine(ch34(rz_kh("kh_symbol")) + "," + ch34(rz_kh("grk_Nazwa")))
@@ -569,13 +562,13 @@ Public Class Zapis_EPP
         licz_rzedow = 0
         For Each rzad In kontrahenci_wybrani.Rows
             licz_rzedow = licz_rzedow + 1
-            pg1.Value = pg_start + 30 + Int(licz_rzedow / licz_tak_nie * 5)
+            pg1.Value = pg_start + 30 + Int(licz_rzedow / liczba_wybranych * 5)
             If IsDBNull(rzad("kh_id")) = False Then
                 rz_cechy = sd_ckh.Select("kh_id =" & rzad("kh_id").ToString)
                 If rz_cechy.Length > 0 Then
-                    For twartr = 0 To rz_cechy.Length - 1
-                        If IsDBNull(rz_cechy(twartr)("ckh_Nazwa")) = False Then
-                            SW.WriteLine(ch34(rz_cechy(twartr)("kh_symbol")) & "," & ch34(rz_cechy(twartr)("ckh_Nazwa")))
+                    For nr_cechy = 0 To rz_cechy.Length - 1
+                        If IsDBNull(rz_cechy(nr_cechy)("ckh_Nazwa")) = False Then
+                            SW.WriteLine(ch34(rz_cechy(nr_cechy)("kh_symbol")) & "," & ch34(rz_cechy(nr_cechy)("ckh_Nazwa")))
                         End If
                     Next
                 End If
@@ -587,7 +580,7 @@ Public Class Zapis_EPP
         sd_kh.Dispose()
         sd_ckh.Dispose()
 
-        Return stop_gt
+        Return wynik
 
     End Function
 
