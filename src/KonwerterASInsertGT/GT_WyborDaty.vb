@@ -5,7 +5,6 @@ Public Class GT_WyborDaty
     Private LDataDo As Date
     Private LDataNieokreslona As Boolean = False
     Private LInited As Boolean = False
-    Private LRodzajDaty As Integer = 0
     Private LPierwotnyTekstLinka As String = ""
 
     Private MnuNieokreslony As ToolStripMenuItem
@@ -63,7 +62,7 @@ Public Class GT_WyborDaty
     Public Function Init(ByVal LinkLabelWinForm As System.Windows.Forms.LinkLabel _
                          , ByVal ContexMenuWinFom As ContextMenuStrip _
                          , ByVal OkresStartowy As enumWyborDatyOkresy) As Boolean
-        Dim Err As Boolean = True
+        Dim Wynik As Boolean = True
 
         '*** Pobierz zmienne wejsjiowe
         LMnu = ContexMenuWinFom
@@ -269,12 +268,12 @@ Public Class GT_WyborDaty
                 Call MnuOst7dni_Click(Nothing, Nothing)
             Case Else
                 Call blad("Błedny okres startowy", Nothing, Nothing, Nothing)
-                Err = False
+                Wynik = False
 
         End Select
 
-        Init = Err
-        LInited = Err
+        Init = Wynik
+        LInited = Wynik
 
     End Function
     ''' <summary>
@@ -468,11 +467,11 @@ Public Class GT_WyborDaty
     End Sub
     Private Sub MnuBiezKw_Click(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim prz As Integer
+        Dim kwartal As Integer
         ' Integer division maps months 1-12 to quarters 1-4. For August, (8 - 1) \ 3 + 1 = 3, the
         ' start month is 3 * 3 - 2 = 7, and the range runs from 1 July to 30 September.
-        prz = (Today.Month - 1) \ 3 + 1
-        LDataOd = New Date(Today.Year, prz * 3 - 2, 1)
+        kwartal = (Today.Month - 1) \ 3 + 1
+        LDataOd = New Date(Today.Year, kwartal * 3 - 2, 1)
         LDataDo = LDataOd.AddMonths(3).AddDays(-1)
         LDataNieokreslona = False
 

@@ -60,7 +60,6 @@ Public Class Konfiguracja_RALSAZA
 
     Public Function WriteConfig(Optional ByVal SQLConnection As SqlClient.SqlConnection = Nothing) As Boolean
 
-        Dim dtCheckVatRT As New DataTable
         Dim MyConn As SqlClient.SqlConnection
         Dim Curr_gkonf_id, NewId As Integer
         Dim MyTrans As SqlClient.SqlTransaction = Nothing

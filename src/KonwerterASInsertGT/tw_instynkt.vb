@@ -50,7 +50,6 @@ Public Class tw_instynkt
     Dim twidwybr As Integer = -1
     Dim inited As Boolean = False
     Dim magid As Integer
-    ''#1 test pozycji scrollbara 
     Dim _fm_form As Object = Nothing
     Public Property fm_form() As Object
         Get
@@ -78,12 +77,6 @@ Public Class tw_instynkt
             _ilosc_pozycji_instynkt = Value
         End Set
     End Property
-    ''#1 test pozycji scrollbara 
-
-    Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As Long, ByVal nIndex As Long) As Long
-    Const GWL_STYLE As Integer = -16
-    Const WS_HSCROLL As Integer = &H100000
-    Const WS_VSCROLL As Integer = &H200000
 
 #End Region
 
@@ -96,18 +89,17 @@ Public Class tw_instynkt
         inited = False
         twidwybr = -1
     End Sub
-    Public Sub Init(ByVal SymbolKh_TextBox As TextBox, ByVal NazwaKh_Label As Label, ByVal TowarCena_Label As Label, ByVal InstynktLista_ListBox As ListBox, ByVal MagazynId As Integer, ByVal SqlConn As SqlConnection, ByVal ToolTipInfo As ToolTip, ByVal GT_TypDokumentu As Integer, Optional ByVal InstynktSzerokosc As Integer = 500, Optional ByVal InstynktIloscPoz As Integer = 10)
+    Public Sub Init(ByVal SymbolTw_TextBox As TextBox, ByVal NazwaTw_Label As Label, ByVal TowarCena_Label As Label, ByVal InstynktLista_ListBox As ListBox, ByVal MagazynId As Integer, ByVal SqlConn As SqlConnection, ByVal ToolTipInfo As ToolTip, ByVal GT_TypDokumentu As Integer, Optional ByVal InstynktSzerokosc As Integer = 500, Optional ByVal InstynktIloscPoz As Integer = 10)
         Dim tDzialanie As Boolean
         Dim dtp As New DataTable
-        Dim gt_typ As Integer = GT_TypDokumentu
         rozmiar_instynkt_szerokosc = InstynktSzerokosc
         ilosc_pozycji_instynkt = InstynktIloscPoz
 
         myconn = SqlConn
-        sb_symbol = SymbolKh_TextBox
+        sb_symbol = SymbolTw_TextBox
         sb_symbol_ins = InstynktLista_ListBox
         sb_cena = TowarCena_Label
-        sb_nazwa = NazwaKh_Label
+        sb_nazwa = NazwaTw_Label
         sb_nazwa.Text = ""
         sb_cena.Text = ""
         sb_symbol.Text = ""
@@ -129,7 +121,7 @@ Public Class tw_instynkt
             TwTowary.PrimaryKey = towarysort
             ' Settings are read per document type with subtype 0. With no row, or with a null
             ' column, the field defaults declared above stay in force.
-            tDzialanie = sql_Select(myconn, tDzialanie, dtp, "SELECT dkp_InsxTwSortuj, dkp_InsxTwWarunekAnd, dkp_InsxLiczbaPozTw, dkp_InsxTwBezZerowych, dkp_InsxTwRezerwacje FROM dbo.dok_Parametr WHERE dkp_Typ=" & gt_typ.ToString & " AND dkp_Podtyp=0", "Błąd odczytu parametrów instynktu", Nothing, 1500)
+            tDzialanie = sql_Select(myconn, tDzialanie, dtp, "SELECT dkp_InsxTwSortuj, dkp_InsxTwWarunekAnd, dkp_InsxLiczbaPozTw, dkp_InsxTwBezZerowych, dkp_InsxTwRezerwacje FROM dbo.dok_Parametr WHERE dkp_Typ=" & GT_TypDokumentu.ToString & " AND dkp_Podtyp=0", "Błąd odczytu parametrów instynktu", Nothing, 1500)
             If tDzialanie AndAlso dtp.Rows.Count >= 1 Then
                 If Not IsDBNull(dtp.Rows(0)("dkp_InsxTwSortuj")) Then insx_sort = dtp.Rows(0)("dkp_InsxTwSortuj")
                 If Not IsDBNull(dtp.Rows(0)("dkp_InsxTwWarunekAnd")) Then insx_and = dtp.Rows(0)("dkp_InsxTwWarunekAnd")
@@ -172,10 +164,9 @@ Public Class tw_instynkt
                         sb_symbol_ins.IntegralHeight = True
                         sb_symbol_ins.Location = New System.Drawing.Point(sb_symbol.Location.X, sb_symbol.Location.Y + sb_symbol.Size.Height + 5)
                         ' Height is the row count capped at ilosc_pozycji_instynkt, plus 2.5 rows
-                        ' of margin, because IIf(True, ...) always takes the first branch. For
-                        ' example, 15 hits, a cap of 10 and ItemHeight 13 give 10*13 + 32.5 =
+                        ' of margin. For example, 15 hits, a cap of 10 and ItemHeight 13 give 10*13 + 32.5 =
                         ' 162.5.
-                        sb_symbol_ins.Size = New System.Drawing.Size(rozmiar_instynkt_szerokosc, IIf(dti.Rows.Count > ilosc_pozycji_instynkt, ilosc_pozycji_instynkt, dti.Rows.Count) * sb_symbol_ins.ItemHeight + IIf(True, 2.5 * sb_symbol_ins.ItemHeight, sb_symbol_ins.ItemHeight))
+                        sb_symbol_ins.Size = New System.Drawing.Size(rozmiar_instynkt_szerokosc, IIf(dti.Rows.Count > ilosc_pozycji_instynkt, ilosc_pozycji_instynkt, dti.Rows.Count) * sb_symbol_ins.ItemHeight + 2.5 * sb_symbol_ins.ItemHeight)
                         sb_symbol_ins.BringToFront()
                         sb_symbol_ins.Items.Clear()
 
@@ -284,7 +275,6 @@ Public Class tw_instynkt
     End Function
 
     Public Sub InstynktKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
-        Dim lista_insynkt As New DataTable()
         Dim tDzialanie As Boolean
         If inited Then
             Dim tx_nazwa As String = sb_nazwa.Text
