@@ -19,7 +19,7 @@ Public Class Wspolne_RALSAZA
                 PelnaWersja = False
             End If
             ret = Wspolne_RALSAZA.blad_opis(opis_par, ex, mycon, db, PelnaWersja)
-            MsgBox(ret, MsgBoxStyle.Critical, "Konwerter AutoStacja dla Insert GT".Replace("_", " ").Trim())
+            MsgBox(ret, MsgBoxStyle.Critical, "Konwerter AutoStacja dla Insert GT")
         End If
         Return ret
     End Function
@@ -288,13 +288,13 @@ Public Class Wspolne_RALSAZA
         Return ret
     End Function
     Public Shared Function LosoweHaslo(ByVal Dlugosc As Byte) As String
-        Dim Stream As String = "1234567890abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
+        Dim Znaki As String = "1234567890abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
         Dim ret As String = ""
         Dim RandNum As System.Security.Cryptography.RandomNumberGenerator = System.Security.Cryptography.RandomNumberGenerator.Create()
         Dim Bajty(3) As Byte
         For i As Byte = 1 To Dlugosc
             RandNum.GetBytes(Bajty)
-            ret &= Stream(CInt(BitConverter.ToUInt32(Bajty, 0) Mod CUInt(Stream.Length)))
+            ret &= Znaki(CInt(BitConverter.ToUInt32(Bajty, 0) Mod CUInt(Znaki.Length)))
         Next
         RandNum.Dispose()
         Return ret
@@ -552,14 +552,10 @@ Public Class Wspolne_RALSAZA
     End Function
 
     Public Shared Function str2sql(ByVal str As String) As String
-        Dim tmp_str As String = str.Replace("'", "''")
-        Return tmp_str
+        Return str.Replace("'", "''")
     End Function
     Public Shared Function str2sqlQuot(ByVal str As String, Optional ByRef BezNChar As Boolean = False) As String
-        Dim tmp_BezNchar As String
-        tmp_BezNchar = IIf(BezNChar, "", "N")
-        Dim tmp_str As String = tmp_BezNchar & "'" & str.Replace("'", "''") & "'"
-        Return tmp_str
+        Return IIf(BezNChar, "", "N") & "'" & str.Replace("'", "''") & "'"
     End Function
     Public Shared Function dt2str(ByVal dt As Object, Optional ByVal sposob As Daty2StrEnum = Daty2StrEnum.Dt2StrPolska) As String
         Dim ret As String = ""
@@ -997,12 +993,12 @@ Public Class Wspolne_RALSAZA
     End Function
     Public Shared Function FindDataXml(ByVal xml As XmlNode, ByVal co As String) As String
         Dim ret As String = ""
-        Dim i As XmlNode
+        Dim wezel As XmlNode
         Try
             If xml IsNot Nothing AndAlso xml.ChildNodes.Count > 0 Then
-                For Each i In xml.ChildNodes
-                    If i.Name.ToUpper() = co.ToUpper Then
-                        ret = i.InnerText
+                For Each wezel In xml.ChildNodes
+                    If wezel.Name.ToUpper() = co.ToUpper Then
+                        ret = wezel.InnerText
                         Exit For
                     End If
                 Next
@@ -1013,12 +1009,12 @@ Public Class Wspolne_RALSAZA
     End Function
     Public Shared Function FindDataXmlAttribute(ByVal xml As XmlNode, ByVal co As String) As String
         Dim ret As String = ""
-        Dim i As XmlAttribute
+        Dim atrybut As XmlAttribute
         Try
             If xml IsNot Nothing AndAlso xml.Attributes.Count > 0 Then
-                For Each i In xml.Attributes
-                    If i.Name.ToUpper() = co.ToUpper Then
-                        ret = i.Value
+                For Each atrybut In xml.Attributes
+                    If atrybut.Name.ToUpper() = co.ToUpper Then
+                        ret = atrybut.Value
                         Exit For
                     End If
                 Next
@@ -1226,8 +1222,8 @@ Public Class Wspolne_RALSAZA
                 End If
             Next
         End If
-        tooltp.Show(tmpstr, CType(obj.Parent, System.Windows.Forms.IWin32Window), CInt(obj.Location.X + (obj.Size.Width / 2)), CInt(obj.Location.Y + 1.5 * obj.Size.Height), 1)
-        tooltp.Show(tmpstr, CType(obj.Parent, System.Windows.Forms.IWin32Window), CInt(obj.Location.X + (obj.Size.Width / 2)), CInt(obj.Location.Y + 1.5 * obj.Size.Height), 5000)
+        tooltp.Show(tmpstr, obj.Parent, CInt(obj.Location.X + (obj.Size.Width / 2)), CInt(obj.Location.Y + 1.5 * obj.Size.Height), 1)
+        tooltp.Show(tmpstr, obj.Parent, CInt(obj.Location.X + (obj.Size.Width / 2)), CInt(obj.Location.Y + 1.5 * obj.Size.Height), 5000)
     End Sub
     Public Shared Sub TipShowUni(ByVal obj As Control, ByVal tooltp As ToolTip, ByVal tekst As String, ByVal DodajX As Integer, ByVal DodajY As Integer, Optional ByVal PodzielSlowa As Boolean = False)
         Dim tmpstr As String = tekst
@@ -1243,8 +1239,8 @@ Public Class Wspolne_RALSAZA
                 End If
             Next
         End If
-        tooltp.Show(tmpstr, CType(obj.Parent, System.Windows.Forms.IWin32Window), obj.Location.X + DodajX, obj.Location.Y + DodajY, 1)
-        tooltp.Show(tmpstr, CType(obj.Parent, System.Windows.Forms.IWin32Window), obj.Location.X + DodajX, obj.Location.Y + DodajY, 5000)
+        tooltp.Show(tmpstr, obj.Parent, obj.Location.X + DodajX, obj.Location.Y + DodajY, 1)
+        tooltp.Show(tmpstr, obj.Parent, obj.Location.X + DodajX, obj.Location.Y + DodajY, 5000)
     End Sub
     Public Shared Function StrIsLastCharWhite(ByVal strText As String) As Boolean
         Dim ret As Boolean = False
@@ -1258,10 +1254,8 @@ Public Class Wspolne_RALSAZA
         Return ret
     End Function
     Public Shared Function StrSplitWhiteCharacters(ByVal strTmp As String) As String()
-        Dim nazwy() As String
         Dim nazwytmp() As String = strTmp.Split()
         Dim nazwy_lista As New Generic.List(Of String)
-        nazwy_lista.Clear()
         For Each element As String In nazwytmp
             Dim slowo As String = element.Trim
             If slowo.Length > 0 Then
@@ -1283,8 +1277,7 @@ Public Class Wspolne_RALSAZA
         If nazwy_lista.Count = 0 Then
             nazwy_lista.Add("")
         End If
-        nazwy = nazwy_lista.ToArray()
-        Return nazwy
+        Return nazwy_lista.ToArray()
     End Function
     Public Enum Daty2StrEnum As Integer
         Dt2StrPolska = 0
@@ -1708,7 +1701,7 @@ Public Class Wspolne_RALSAZA
     End Function
     Public Shared Function SetInsertGT_pd_Sesja(ByVal UserId As Integer, ByVal ApplicationId As pdSesjaApplicationId, ByVal SqlConn As SqlConnection) As Boolean
         Dim MyDt As New DataTable
-        Dim SqlComm As String
+        Dim SqlSkrypt As String
         Dim SqlParams(4) As SqlParameter
         If SqlConn.State <> ConnectionState.Open Then
             Try
@@ -1722,23 +1715,23 @@ Public Class Wspolne_RALSAZA
                           "Błąd odczytu informacji o blokadzie Subiekt/Rewizor") OrElse MyDt.Rows.Count <> 1 Then
             Return False
         End If
-        SqlComm = "DECLARE @uid" & vbTab & vbTab & "AS INT" & vbCrLf
-        SqlComm &= "DECLARE @hid" & vbTab & vbTab & "AS TNazwa" & vbCrLf
-        SqlComm &= "DECLARE @apid" & vbTab & vbTab & "AS INT" & vbCrLf
-        SqlComm &= "DECLARE @dataRew " & vbTab & "AS datetime" & vbCrLf
-        SqlComm &= "DECLARE @dataSub " & vbTab & "AS datetime" & vbCrLf
-        SqlComm &= "SET @uid =" & vbTab & vbTab & "@P1" & vbCrLf
-        SqlComm &= "SET @hid =" & vbTab & vbTab & "@P2" & vbCrLf
-        SqlComm &= "SET @apid =" & vbTab & vbTab & "@P3" & vbCrLf
-        SqlComm &= "SET @dataRew =" & vbTab & "@P4" & vbCrLf
-        SqlComm &= "SET @dataSub =" & vbTab & "@P5" & vbCrLf
-        SqlComm &= "DELETE FROM pd_Sesja WHERE ss_spid = @@SPID" & vbCrLf
-        SqlComm &= "DELETE FROM dok_MagDysp WHERE md_spid = @@SPID" & vbCrLf
-        SqlComm &= "UPDATE pd_Sesja SET ss_uid = @uid, ss_hid = @hid, ss_apid = @apid, ss_data = getdate(), ss_ignore = 0 , ss_data_zamkniecia = @dataSub, ss_data_blokady_rach = @dataRew WHERE ss_spid = @@spid" & vbCrLf
-        SqlComm &= "IF @@ROWCOUNT<=0" & vbCrLf
-        SqlComm &= "BEGIN" & vbCrLf
-        SqlComm &= vbTab & "INSERT INTO pd_Sesja (ss_spid, ss_uid, ss_hid, ss_apid, ss_data_zamkniecia, ss_data_blokady_rach) VALUES (@@spid, @uid, @hid, @apid, @dataSub, @dataRew)" & vbCrLf
-        SqlComm &= "END" & vbCrLf
+        SqlSkrypt = "DECLARE @uid" & vbTab & vbTab & "AS INT" & vbCrLf
+        SqlSkrypt &= "DECLARE @hid" & vbTab & vbTab & "AS TNazwa" & vbCrLf
+        SqlSkrypt &= "DECLARE @apid" & vbTab & vbTab & "AS INT" & vbCrLf
+        SqlSkrypt &= "DECLARE @dataRew " & vbTab & "AS datetime" & vbCrLf
+        SqlSkrypt &= "DECLARE @dataSub " & vbTab & "AS datetime" & vbCrLf
+        SqlSkrypt &= "SET @uid =" & vbTab & vbTab & "@P1" & vbCrLf
+        SqlSkrypt &= "SET @hid =" & vbTab & vbTab & "@P2" & vbCrLf
+        SqlSkrypt &= "SET @apid =" & vbTab & vbTab & "@P3" & vbCrLf
+        SqlSkrypt &= "SET @dataRew =" & vbTab & "@P4" & vbCrLf
+        SqlSkrypt &= "SET @dataSub =" & vbTab & "@P5" & vbCrLf
+        SqlSkrypt &= "DELETE FROM pd_Sesja WHERE ss_spid = @@SPID" & vbCrLf
+        SqlSkrypt &= "DELETE FROM dok_MagDysp WHERE md_spid = @@SPID" & vbCrLf
+        SqlSkrypt &= "UPDATE pd_Sesja SET ss_uid = @uid, ss_hid = @hid, ss_apid = @apid, ss_data = getdate(), ss_ignore = 0 , ss_data_zamkniecia = @dataSub, ss_data_blokady_rach = @dataRew WHERE ss_spid = @@spid" & vbCrLf
+        SqlSkrypt &= "IF @@ROWCOUNT<=0" & vbCrLf
+        SqlSkrypt &= "BEGIN" & vbCrLf
+        SqlSkrypt &= vbTab & "INSERT INTO pd_Sesja (ss_spid, ss_uid, ss_hid, ss_apid, ss_data_zamkniecia, ss_data_blokady_rach) VALUES (@@spid, @uid, @hid, @apid, @dataSub, @dataRew)" & vbCrLf
+        SqlSkrypt &= "END" & vbCrLf
         SqlParams(0) = New SqlParameter("@P1", UserId)
         SqlParams(0).SqlDbType = SqlDbType.Int
         SqlParams(1) = New SqlParameter("@P2", Environment.MachineName)
@@ -1749,7 +1742,7 @@ Public Class Wspolne_RALSAZA
         SqlParams(3).SqlDbType = SqlDbType.DateTime
         SqlParams(4) = New SqlParameter("@P5", MyDt.Rows(0).Item("bl_BlokadaRew"))
         SqlParams(4).SqlDbType = SqlDbType.DateTime
-        Return Wspolne_RALSAZA.sql_Exec(SqlConn, True, SqlComm, "Bład ustawienia sesji połączenia z Insert GT", Nothing, SqlParams)
+        Return Wspolne_RALSAZA.sql_Exec(SqlConn, True, SqlSkrypt, "Bład ustawienia sesji połączenia z Insert GT", Nothing, SqlParams)
     End Function
     Public Shared Function konfig_check(ByVal obj As TextBox, ByVal tooltp As ToolTip, Optional ByVal blad_opis As String = "Parametr musi być wpisany") As Boolean
         Dim ret As Boolean = True
@@ -1988,10 +1981,10 @@ Public Class Wspolne_RALSAZA
     ''' <param name="WartoscDomyslna">Wartość pola domyślna dla wszystkich typów dokumentów (wartasc zależna od typu pola w ENUM PolaWlasneTypEnum)</param>
     ''' <returns>Ostatni wstawiony indeks, -2 jeżeli istnieje pole o tej nazwie. -1 w przypadku jakiejkolwiek niemožliwości założenia pola.</returns>
     Public Shared Function ZalozPoleWlasne(ByVal SQLConnection As SqlConnection, ByVal RodzajPolaWlasnego As PolaWlasneTypEnum, ByVal NazwaPolaWlasnego As String, ByVal DlaTypuDokumentowNazwa As String, ByVal TypObiektu() As Integer, ByVal PoleWymagane As Boolean, Optional ByVal PominacPytanie As Boolean = False, Optional ByVal DomyslneSortowanie As Boolean = True, Optional ByVal FormatPola As Integer = 0, Optional ByVal IdSlownika As Integer = -1, Optional ByVal PwSQLSelect As String = "", Optional ByVal WartoscDomyslna As Object = Nothing) As Integer
-        Dim BeginTrans As SqlTransaction = Nothing
-        Dim SqlComm() As String
+        Dim Trans As SqlTransaction = Nothing
+        Dim SqlSkrypty() As String
         Dim NewPolaId As Integer, NewPoleIdX As Integer
-        Dim RetultId As Integer = -1, RetBool As Boolean = False, DefValue As String
+        Dim WynikId As Integer = -1, RetBool As Boolean = False, DefValue As String
         Dim DefField As String = ""
         'RodzajPolaWlasnego - 1 daty, 2 int, 3 tekst, 4 kwota, 5 słownik
         'FormatPola:
@@ -2007,9 +2000,9 @@ Public Class Wspolne_RALSAZA
         If Not CzyIstniejePoleWlase(SQLConnection, RodzajPolaWlasnego, NazwaPolaWlasnego, TypObiektu) Then
             If PominacPytanie OrElse MsgBox("Czy założyć pole własne " & If(DlaTypuDokumentowNazwa.Length > 0, "dla " & DlaTypuDokumentowNazwa, "") & " : " & NazwaPolaWlasnego & " ?", MsgBoxStyle.YesNo, "Pytanie pole własne: " & NazwaPolaWlasnego) = MsgBoxResult.Yes Then
                 Try
-                    Dim Pozycje As String = ZnajdzWolnePoleWlasne(SQLConnection, RodzajPolaWlasnego, TypObiektu)
+                    Dim WolnePole As String = ZnajdzWolnePoleWlasne(SQLConnection, RodzajPolaWlasnego, TypObiektu)
                     Dim TypPola As Integer
-                    If Pozycje.Length > 0 Then
+                    If WolnePole.Length > 0 Then
                         TypPola = RodzajPolaWlasnego
                         If WartoscDomyslna Is Nothing Then
                             DefValue = "NULL"
@@ -2091,46 +2084,46 @@ Public Class Wspolne_RALSAZA
                             End If
                         End If
 
-                        BeginTrans = SQLConnection.BeginTransaction()
+                        Trans = SQLConnection.BeginTransaction()
                         If RodzajPolaWlasnego = PolaWlasneTypEnum.StandardoweKontrahenci Or RodzajPolaWlasnego = PolaWlasneTypEnum.StandardoweTowary Then
-                            ReDim SqlComm(0)
-                            SqlComm(0) = "UPDATE dbo." & PwSQLSelect & " SET " & Pozycje & "=" & Wspolne_RALSAZA.str2sqlQuot(NazwaPolaWlasnego)
-                            If IsNumeric(Right(Pozycje, 1)) AndAlso Integer.TryParse(Right(Pozycje, 1), NewPolaId) Then
+                            ReDim SqlSkrypty(0)
+                            SqlSkrypty(0) = "UPDATE dbo." & PwSQLSelect & " SET " & WolnePole & "=" & Wspolne_RALSAZA.str2sqlQuot(NazwaPolaWlasnego)
+                            If IsNumeric(Right(WolnePole, 1)) AndAlso Integer.TryParse(Right(WolnePole, 1), NewPolaId) Then
                             Else
                                 NewPolaId = -1
                             End If
-                            RetBool = sql_Exec(SQLConnection, True, SqlComm, "Bład dodania pola: " & NazwaPolaWlasnego, BeginTrans)
+                            RetBool = sql_Exec(SQLConnection, True, SqlSkrypty, "Bład dodania pola: " & NazwaPolaWlasnego, Trans)
                         Else
 
-                            NewPolaId = tbl_insIdent_max_id(SQLConnection, "pw_Pole", TypObiektu.Length, BeginTrans)
+                            NewPolaId = tbl_insIdent_max_id(SQLConnection, "pw_Pole", TypObiektu.Length, Trans)
                             If NewPolaId > 0 Then
                                 NewPoleIdX = 0
-                                ReDim SqlComm(-1)
-                                ReDim Preserve SqlComm(TypObiektu.Length - 1)
+                                ReDim SqlSkrypty(-1)
+                                ReDim Preserve SqlSkrypty(TypObiektu.Length - 1)
                                 For Each TypDokIds In TypObiektu
-                                    SqlComm(NewPoleIdX) = "INSERT INTO dbo.pw_Pole (pwp_Id,pwp_TypObiektu,pwp_Pole,pwp_Typ,pwp_Format,pwp_Nazwa,pwp_RodzajSlownika,pwp_Wymagane,pwp_IdSlownika,pwp_Select,pwp_SortSelect," & DefField & ") VALUES ("
-                                    SqlComm(NewPoleIdX) &= (NewPolaId + (NewPoleIdX)).ToString _
+                                    SqlSkrypty(NewPoleIdX) = "INSERT INTO dbo.pw_Pole (pwp_Id,pwp_TypObiektu,pwp_Pole,pwp_Typ,pwp_Format,pwp_Nazwa,pwp_RodzajSlownika,pwp_Wymagane,pwp_IdSlownika,pwp_Select,pwp_SortSelect," & DefField & ") VALUES ("
+                                    SqlSkrypty(NewPoleIdX) &= (NewPolaId + (NewPoleIdX)).ToString _
                                         & "," & TypDokIds.ToString _
-                                        & "," & Wspolne_RALSAZA.str2sqlQuot(Pozycje) _
+                                        & "," & Wspolne_RALSAZA.str2sqlQuot(WolnePole) _
                                         & "," & TypPola.ToString _
                                         & "," & FormatPola.ToString _
                                         & "," & Wspolne_RALSAZA.str2sqlQuot(NazwaPolaWlasnego)
-                                    SqlComm(NewPoleIdX) &= ",0," & _
+                                    SqlSkrypty(NewPoleIdX) &= ",0," & _
                                             IIf(PoleWymagane, "1", "0") & "," & IdSlownika.ToString & "," & PwSQLSelect & "," & _
                                             IIf(DomyslneSortowanie, "1", "0") & "," & DefValue & ")"
                                     NewPoleIdX += 1
                                 Next
-                                RetBool = sql_Exec(SQLConnection, True, SqlComm, "Bład dodania pola: " & NazwaPolaWlasnego, BeginTrans)
+                                RetBool = sql_Exec(SQLConnection, True, SqlSkrypty, "Bład dodania pola: " & NazwaPolaWlasnego, Trans)
                             Else
                                 RetBool = False
                                 blad("Błąd nadania identyfikatora")
                             End If
                         End If
                         If RetBool Then
-                            BeginTrans.Commit()
-                            RetultId = NewPolaId
+                            Trans.Commit()
+                            WynikId = NewPolaId
                         Else
-                            BeginTrans.Rollback()
+                            Trans.Rollback()
                         End If
                     Else
                         blad("Nie udało się znaleźć wolnego pola własnego dla wszystkich typów dokumentów")
@@ -2138,8 +2131,8 @@ Public Class Wspolne_RALSAZA
                 Catch ex As Exception
                     blad("Bład dodania pola: " & NazwaPolaWlasnego, ex)
                     Try
-                        If BeginTrans IsNot Nothing Then
-                            BeginTrans.Rollback()
+                        If Trans IsNot Nothing Then
+                            Trans.Rollback()
                         End If
                     Catch ex1 As Exception
 
@@ -2148,9 +2141,9 @@ Public Class Wspolne_RALSAZA
             End If
         Else
             blad("Pole własne: " & NazwaPolaWlasnego & " istnieje, więc nie zakładam")
-            RetultId = -2
+            WynikId = -2
         End If
-        Return RetultId
+        Return WynikId
     End Function
     Public Shared Function WersjaGT(ByVal StrWersja As String) As Integer
         Dim RetWersja As Integer = -1
