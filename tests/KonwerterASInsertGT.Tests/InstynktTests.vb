@@ -1,4 +1,4 @@
-' tw_instynkt's product search in a symbol box, as a derived form class uses it (job 14).
+' tw_instynkt's product search in a symbol box, as a derived form class uses it.
 Public Class InstynktTests
     Implements IClassFixture(Of BazaKlasy)
     Private ReadOnly Conn As SqlClient.SqlConnection

@@ -1,5 +1,4 @@
-' Form1's window and handlers (issue 3), the import log window LogImportu (issue 4) and the
-' "O programie" box (issue 8).
+' Form1's window and handlers, the import log window LogImportu and the "O programie" box.
 Imports System.Reflection
 Imports System.Threading
 

@@ -1,4 +1,4 @@
-' The SQL helpers and the settings table run on the SQL Server stand-in (issue 11).
+' The SQL helpers and the settings table run on the SQL Server stand-in.
 Imports System.Data.SqlClient
 
 ''' <summary>One stand-in for a test class (IClassFixture): started before its first test, stopped after its last.</summary>

@@ -1,4 +1,4 @@
-' Wspolne_RALSAZA's public helpers (job 15): those on the demo company first, then the pure ones.
+' Wspolne_RALSAZA's public helpers: those on the demo company first, then the pure ones.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Xml

@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports System.Drawing.Printing
 Imports System.Reflection
 
-''' <summary>GT_WyborDaty's menu and its two dialogs (issue 9).</summary>
+''' <summary>GT_WyborDaty's menu and its two dialogs.</summary>
 Public Class WyborDatyOkresyTests
     Private ReadOnly Okno As New Form
     Private ReadOnly Lnk As New LinkLabel
@@ -116,7 +116,7 @@ Public Class WyborDatyOkresyTests
     End Sub
 End Class
 
-''' <summary>RegistryConfiguration under a test program's own key (issue 7).</summary>
+''' <summary>RegistryConfiguration under a test program's own key.</summary>
 Public Class RegistryConfigurationTests
     Implements IDisposable
     Private ReadOnly Program As String = "KonwerterASInsertGT.Tests " & Guid.NewGuid().ToString("N")
@@ -147,7 +147,7 @@ Public Class RegistryConfigurationTests
     End Sub
 End Class
 
-''' <summary>DataGridPrinter on the category grid as bt_PokazKategorie and fm_kategorie set it up (issue 10).</summary>
+''' <summary>DataGridPrinter on the category grid as bt_PokazKategorie and fm_kategorie set it up.</summary>
 Public Class DataGridPrinterTests
     Private ReadOnly Okno As New Form
     Private ReadOnly Dgv As New DataGridView With {.AllowUserToAddRows = False, .RowHeadersVisible = False}

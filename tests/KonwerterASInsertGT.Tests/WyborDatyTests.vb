@@ -1,4 +1,4 @@
-' GT_WyborDaty's event, callback and Zakoncz (job 16); the ranges of its menu items are tested elsewhere.
+' GT_WyborDaty's event, callback and Zakoncz; the ranges of its menu items are tested elsewhere.
 Public Class WyborDatyTests
     Private WithEvents Wybor As GT_WyborDaty
     Private Zdarzenia As Integer

@@ -1,4 +1,4 @@
-' Zapis_EPP's section writers on the demo company, and its field helpers (job 13).
+' Zapis_EPP's section writers on the demo company, and its field helpers.
 Public Class ZapisEppTests
     Implements IClassFixture(Of BazaKlasy)
     Private ReadOnly Conn As SqlClient.SqlConnection
