@@ -195,7 +195,6 @@ Partial Public Class Form1
     ''' import routine, with progress, logging and abort support.
     ''' </summary>
     Private Sub import_as(ByVal plik As String)
-        Dim dtstart As DateTime = DateTime.UtcNow
 
 
 
