@@ -934,11 +934,11 @@ Public Class Wspolne_RALSAZA
                                                   Optional ByVal z_formatowaniem As Boolean = False) As Boolean
         Dim ret As Boolean = True
         Dim Zapamietana_Komorka As DataGridViewCell
-        Dim DGV As DataGridViewColumn
+        Dim Kolumna As DataGridViewColumn
         Dim AktKompletKom As String = ""
         Dim AktNazwyKol As String = ""
-        Dim kol_liczby_formaty() As String = Nothing
-        Dim bkp_foramtow As String() = Nothing
+        Dim kol_liczbowe() As String = Nothing
+        Dim bkp_formatow As String() = Nothing
         Try
             If grid.CurrentCell IsNot Nothing Then
                 Zapamietana_Komorka = grid.CurrentCell
@@ -951,14 +951,14 @@ Public Class Wspolne_RALSAZA
             Dim i As Integer
             If Not z_formatowaniem Then
                 Dim lnum As Integer = 0
-                For Each DGV In grid.Columns
-                    If DGV.Visible And (DGV.ValueType.ToString.Contains("System.Int") Or DGV.ValueType.ToString = "System.Decimal") Then
+                For Each Kolumna In grid.Columns
+                    If Kolumna.Visible And (Kolumna.ValueType.ToString.Contains("System.Int") Or Kolumna.ValueType.ToString = "System.Decimal") Then
                         lnum = lnum + 1
-                        ReDim Preserve kol_liczby_formaty(lnum - 1)
-                        ReDim Preserve bkp_foramtow(lnum - 1)
-                        kol_liczby_formaty(lnum - 1) = DGV.Name
-                        bkp_foramtow(lnum - 1) = DGV.DefaultCellStyle.Format
-                        DGV.DefaultCellStyle.Format = "0.00"
+                        ReDim Preserve kol_liczbowe(lnum - 1)
+                        ReDim Preserve bkp_formatow(lnum - 1)
+                        kol_liczbowe(lnum - 1) = Kolumna.Name
+                        bkp_formatow(lnum - 1) = Kolumna.DefaultCellStyle.Format
+                        Kolumna.DefaultCellStyle.Format = "0.00"
                     End If
                 Next
             End If
@@ -972,9 +972,9 @@ Public Class Wspolne_RALSAZA
                 dataObj.SetData(DataFormats.Text, AktNazwyKol)
                 Clipboard.SetDataObject(dataObj)
             End If
-            If Not z_formatowaniem And kol_liczby_formaty IsNot Nothing Then
-                For i = 0 To kol_liczby_formaty.Length - 1
-                    grid.Columns(kol_liczby_formaty(i)).DefaultCellStyle.Format = bkp_foramtow(i)
+            If Not z_formatowaniem And kol_liczbowe IsNot Nothing Then
+                For i = 0 To kol_liczbowe.Length - 1
+                    grid.Columns(kol_liczbowe(i)).DefaultCellStyle.Format = bkp_formatow(i)
                 Next
             End If
             grid.ClearSelection()
@@ -1260,18 +1260,18 @@ Public Class Wspolne_RALSAZA
             Dim slowo As String = element.Trim
             If slowo.Length > 0 Then
                 Dim i As Integer = 0
-                Dim strtmp2 As String = ""
+                Dim fragment As String = ""
                 While i <= slowo.Length - 1
-                    Dim widechar As Char
-                    widechar = slowo(i)
-                    strtmp2 = strtmp2 & widechar
-                    If widechar = "." Or widechar = "," Or widechar = ";" Or widechar = "-" Then
-                        nazwy_lista.Add(strtmp2)
-                        strtmp2 = ""
+                    Dim znak As Char
+                    znak = slowo(i)
+                    fragment = fragment & znak
+                    If znak = "." Or znak = "," Or znak = ";" Or znak = "-" Then
+                        nazwy_lista.Add(fragment)
+                        fragment = ""
                     End If
                     i += 1
                 End While
-                nazwy_lista.Add(strtmp2)
+                nazwy_lista.Add(fragment)
             End If
         Next
         If nazwy_lista.Count = 0 Then
@@ -1820,10 +1820,10 @@ Public Class Wspolne_RALSAZA
     ''' Przy podaniu dwóch zdefiniowanych wartości równych brak zwracana pierwsza (w porządku rosnącym)
     ''' </returns>
     Public Shared Function PodajGTSlownik(ByVal Nazwa As String, ByVal CoSzukac As EnumSlownikGT, ByVal SqlDstCon As SqlConnection) As SlownikRezultat
-        Dim RetRet As SlownikRezultat = Nothing, sql As String
+        Dim Rezultat As SlownikRezultat = Nothing, sql As String
         Dim MyDT As New DataTable
-        RetRet.ID = -1
-        RetRet.Nazwa = ""
+        Rezultat.ID = -1
+        Rezultat.Nazwa = ""
         Select Case CoSzukac
             Case EnumSlownikGT.CechaTw
                 sql = "SELECT ctw_Id as ID, ctw_nazwa as Nazwa FROM dbo.sl_CechaTw WHERE REPLACE (LTRIM (RTRIM (ctw_nazwa)),' ','')="
@@ -1867,12 +1867,12 @@ Public Class Wspolne_RALSAZA
                 sql = "SELECT -1 as ID, '' as Nazwa WHERE ''="
         End Select
         sql &= str2sqlQuot(Nazwa.Trim.Replace(" ", ""))
-        If Not sql_Select(SqlDstCon, True, MyDT, sql, "Błąd sprawdzania danych") Then Return RetRet
+        If Not sql_Select(SqlDstCon, True, MyDT, sql, "Błąd sprawdzania danych") Then Return Rezultat
         If MyDT.Rows.Count > 0 Then
-            RetRet.ID = MyDT.Rows(0).Item("ID")
-            RetRet.Nazwa = MyDT.Rows(0).Item("Nazwa")
+            Rezultat.ID = MyDT.Rows(0).Item("ID")
+            Rezultat.Nazwa = MyDT.Rows(0).Item("Nazwa")
         End If
-        Return RetRet
+        Return Rezultat
     End Function
     ''' <summary>
     ''' Zwraca nazwę wolnego pola własnego (bez warunków sortowania i formatowania)
@@ -1884,10 +1884,10 @@ Public Class Wspolne_RALSAZA
     ''' <param name="trans">Transakcja</param>
     ''' <returns>Rezultat w postaci nazwy pełnej pola jako String.</returns>
     Public Shared Function ZnajdzWolnePoleWlasne(ByVal SQLConnection As SqlConnection, ByVal RodzajPolaWlasnego As PolaWlasneTypEnum, ByVal TypObiektu() As Integer, Optional ByVal trans As SqlTransaction = Nothing) As String
-        Dim RetRet As String = "", RetBool As Boolean
+        Dim WolnePole As String = "", RetBool As Boolean
         Dim DTTmp As New DataTable
         Dim dbfield As String = ""
-        Dim SqlSel As String, StandardoweSelect As String, i As Integer, dbfield1 As String
+        Dim SqlSel As String, StandardoweSelect As String, i As Integer, PelnaNazwaPola As String
         '>100 pole standardowe. Wartości to PolaWlasneTypEnum
         Dim TypPola As Integer 'pwd_flaga, pwd_tekst, pwd_data, pwd_liczba, pwd_kwota, pwd_fk
         If RodzajPolaWlasnego = PolaWlasneTypEnum.StandardoweKontrahenci Or RodzajPolaWlasnego = PolaWlasneTypEnum.StandardoweTowary Then
@@ -1895,20 +1895,20 @@ Public Class Wspolne_RALSAZA
                 Case PolaWlasneTypEnum.StandardoweTowary
                     StandardoweSelect = "SELECT twp_Nazwa1, twp_Nazwa2, twp_Nazwa3, twp_Nazwa4, twp_Nazwa5, twp_Nazwa6, twp_Nazwa7, twp_Nazwa8 from tw_parametr"
                     dbfield = "twp_Nazwa" 'twp_Nazwa1 to 8
-                    dbfield1 = "tw_Pole" 'tw_Pole01 to 08
+                    PelnaNazwaPola = "tw_Pole" 'tw_Pole01 to 08
                 Case PolaWlasneTypEnum.StandardoweKontrahenci
                     StandardoweSelect = "SELECT khp_Nazwa1, khp_Nazwa2, khp_Nazwa3, khp_Nazwa4, khp_Nazwa5, khp_Nazwa6, khp_Nazwa7, khp_Nazwa8 from kh_parametrG"
                     dbfield = "khp_Nazwa" 'khp_Nazwa1 to 8
-                    dbfield1 = "kh_Pole"
+                    PelnaNazwaPola = "kh_Pole"
                 Case Else
                     StandardoweSelect = ""
                     dbfield = ""
-                    dbfield1 = ""
+                    PelnaNazwaPola = ""
             End Select
             If StandardoweSelect.Length > 0 AndAlso sql_Select(SQLConnection, True, DTTmp, StandardoweSelect, "Bład sprawdzania wolnych pól własnych", trans) AndAlso DTTmp.Rows.Count > 0 Then
                 For i = 1 To 8
                     If IsDBNull(DTTmp.Rows(0).Item(dbfield & i.ToString)) OrElse DTTmp.Rows(0).Item(dbfield & i.ToString).ToString.Trim.Length = 0 OrElse String.IsNullOrEmpty(DTTmp.Rows(0).Item(dbfield & i.ToString).ToString.Trim) Then
-                        RetRet = dbfield & i.ToString
+                        WolnePole = dbfield & i.ToString
                         Exit For
                     End If
                 Next
@@ -1940,19 +1940,19 @@ Public Class Wspolne_RALSAZA
                 RetBool = True 'udało się sprawdzić istnienie tego pola
                 i = 1
                 Do While i <= 10
-                    dbfield1 = dbfield & i.ToString("00")
+                    PelnaNazwaPola = dbfield & i.ToString("00")
                     RetBool = sql_Select(SQLConnection, RetBool, DTTmp, _
-                                  "SELECT * FROM dbo.pw_Pole WHERE pwp_Pole=" & str2sqlQuot(dbfield1) & " AND pwp_TypObiektu IN (" & SqlSel & ") AND pwp_Typ=" & TypPola.ToString, _
+                                  "SELECT * FROM dbo.pw_Pole WHERE pwp_Pole=" & str2sqlQuot(PelnaNazwaPola) & " AND pwp_TypObiektu IN (" & SqlSel & ") AND pwp_Typ=" & TypPola.ToString, _
                                   "Błąd odczytu danych pola własnego", trans)
                     If RetBool AndAlso DTTmp.Rows.Count = 0 Then
-                        RetRet = dbfield1
+                        WolnePole = PelnaNazwaPola
                         Exit Do
                     End If
                     i += 1
                 Loop
             End If
         End If
-        Return RetRet
+        Return WolnePole
     End Function
     ''' <summary>
     ''' Zakłada pole własne. Zwraca ostatni wstawiony indeks, -2 jeżeli występuje pole o takiej nazwie
@@ -2147,9 +2147,9 @@ Public Class Wspolne_RALSAZA
     End Function
     Public Shared Function WersjaGT(ByVal StrWersja As String) As Integer
         Dim RetWersja As Integer = -1
-        Dim tmpvar As String()
-        tmpvar = StrWersja.Split(".")
-        If tmpvar.Length >= 2 AndAlso IsNumeric(tmpvar(1)) AndAlso Not Integer.TryParse(tmpvar(1), RetWersja) Then
+        Dim CzesciWersji As String()
+        CzesciWersji = StrWersja.Split(".")
+        If CzesciWersji.Length >= 2 AndAlso IsNumeric(CzesciWersji(1)) AndAlso Not Integer.TryParse(CzesciWersji(1), RetWersja) Then
             RetWersja = -1
         End If
         Return RetWersja
